@@ -172,6 +172,9 @@ Public Class clsClass_Student
                     ' was.
                     If Not IsDBNull(.Item("idClass_EvaluationCategory")) Then
                         wpClass_EvaluationCategory.Id = .Item("idClass_EvaluationCategory")
+                        ' Its Load filters on the class and category ids as well as its own.
+                        wpClass_EvaluationCategory._Class.Id = IIf(IsDBNull(.Item("idClass")), 0, .Item("idClass"))
+                        wpClass_EvaluationCategory.EvaluationCategory.Id = IIf(IsDBNull(.Item("idEvaluationCategory")), 0, .Item("idEvaluationCategory"))
                         wpClass_EvaluationCategory.Load()
                     End If
                     If Not IsDBNull(.Item("idClass")) Then
@@ -217,7 +220,7 @@ Public Class clsClass_Student
         Dim cnn As New OleDbConnection(clsGeneral.ConnectionString)
         Dim cmd As New OleDbCommand(_Sql, cnn)
         ' Fills the single '?' in the VALUES list.
-        cmd.Parameters.AddWithValue("@TAG", IIf(wpTAG = "", "NULL", wpTAG))
+        cmd.Parameters.AddWithValue("@TAG", IIf(wpTAG = "", DBNull.Value, wpTAG))
         Try
             cnn.Open()
             cmd.CommandType = CommandType.Text

@@ -109,10 +109,12 @@ Public Class clsExam_Question
     '__________________________________________________________________________________________
     Private wpSelectQry As String = " " & _
     "SELECT     EQ.[idExam], EQ.[idQuestion], A.[idAnswer], [Weight], [StudentsAnswer], [AnswerScore], [QuestionOrderNumber], RQ.[idReading] " & _
-    "FROM       tblExam_Question EQ " & _
+    "FROM       (tblExam_Question EQ " & _
     "  INNER JOIN tblAnswer A " & _
-    " ON         A.[idQuestion] = EQ.[idQuestion] " & _
-    " WHERE      ([idExam]= {0}) AND ([idQuestion] = {1}) "
+    " ON         A.[idQuestion] = EQ.[idQuestion]) " & _
+    " LEFT JOIN  tblReading_Question RQ " & _
+    " ON         RQ.[idQuestion] = EQ.[idQuestion] " & _
+    " WHERE      (EQ.[idExam]= {0}) AND (EQ.[idQuestion] = {1}) "
 
 
     ''' <summary>
@@ -188,13 +190,12 @@ Public Class clsExam_Question
         Dim objDBCommand As OleDbCommand
         Dim objDBConnection As OleDbConnection
 
-        ' The formatted text replaces wpSelectQry itself. Exam 12 and question 5 give "([idExam]=
-        ' 12) AND ([idQuestion] = 5)".
-        wpSelectQry = String.Format(wpSelectQry, wpExam.Id.ToString, wpQuestion.Id.ToString)
+        ' Exam 12 and question 5 give "(EQ.[idExam]= 12) AND (EQ.[idQuestion] = 5)".
+        Dim strSelect As String = String.Format(wpSelectQry, wpExam.Id.ToString, wpQuestion.Id.ToString)
 
         ' Establece la conexión y comandos.
         objDBConnection = New OleDbConnection(ConnectionString)
-        objDBCommand = New OleDbCommand(wpSelectQry, objDBConnection)
+        objDBCommand = New OleDbCommand(strSelect, objDBConnection)
 
         ' Intenta abrir una conexión hacia la base de datos.
         Try

@@ -221,12 +221,12 @@ Public Class clsExam_QuestionsCol
         Dim objDBCommand As OleDbCommand
         Dim objDBConnection As OleDbConnection
 
-        ' The formatted text replaces wpSelectQry itself. IdExam 12 gives "(EQ.idExam = 12)".
-        wpSelectQry = String.Format(wpSelectQry, IdExam.ToString)
+        ' IdExam 12 gives "(EQ.idExam = 12)".
+        Dim strSelect As String = String.Format(wpSelectQry, IdExam.ToString)
 
         ' Establece la conexión y comandos.
         objDBConnection = New OleDbConnection(ConnectionString)
-        objDBCommand = New OleDbCommand(wpSelectQry, objDBConnection)
+        objDBCommand = New OleDbCommand(strSelect, objDBConnection)
 
         objDBCommand.CommandType = CommandType.Text
 

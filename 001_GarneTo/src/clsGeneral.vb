@@ -20,10 +20,10 @@ Public Module clsGeneral
             Return (wpDataBasePath)
         End Get
         Set(ByVal value As String)
-            ' A trailing backslash is appended if missing, so DataBasePath & DataBaseName forms a
-            ' full path. A Nothing or empty value throws here.
-            If value.Chars(Len(Trim(value)) - 1) <> "\" Then
-                wpDataBasePath = value & "\"
+            ' A trailing directory separator is appended if missing, so DataBasePath & DataBaseName
+            ' forms a full path. A Nothing or empty value throws here.
+            If value.Chars(Len(Trim(value)) - 1) <> IO.Path.DirectorySeparatorChar Then
+                wpDataBasePath = value & IO.Path.DirectorySeparatorChar
             Else
                 wpDataBasePath = value
             End If

@@ -220,6 +220,24 @@ Public Class clsHistoryExamsCol
         End Set
     End Property
 
+    Public WriteOnly Property Result() As Double
+        Set(ByVal value As Double)
+            Me.wpResult = value
+        End Set
+    End Property
+
+    Public WriteOnly Property ValueResult1() As Double
+        Set(ByVal value As Double)
+            Me.wpValueResult1 = value
+        End Set
+    End Property
+
+    Public WriteOnly Property ValueResult2() As Double
+        Set(ByVal value As Double)
+            Me.wpValueResult2 = value
+        End Set
+    End Property
+
     ''' <summary>
     ''' Loads every row of tblHistoryExam with no filter and appends the rows to existing items, so
     ''' calling it twice duplicates them. Null columns become 0, "", False or 1-Jan-1900.

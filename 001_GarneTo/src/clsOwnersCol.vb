@@ -83,7 +83,7 @@ Public Class clsOwnersCol
         End If
     End Sub
 
-    Private Sub New()
+    Public Sub New()
         wpSelectCMD = " SELECT    [OwnerKey] , " & _
          "         [Name] , " & _
          "         [Visible] " & _

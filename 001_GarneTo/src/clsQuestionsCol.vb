@@ -357,8 +357,8 @@ Public Class clsQuestionsCol
 
     ''' <summary>
     ''' Loads non-retired questions that are not part of any reading. The filter is subtheme ids,
-    ''' else theme ids, else the subject. Subtheme wins over theme and theme over subject; a value
-    ''' that compares equal to zero means that level is not used.
+    ''' else theme ids, else the subject. Subtheme wins over theme and theme over subject; a list
+    ''' that is "" or "0" means that level is not used.
     ''' </summary>
     Public Sub LoadFilter(ByVal idSubject As Long, ByVal idTheme As String, ByVal idSubtheme As String, Optional ByVal onlyInteractive As Boolean = False)
         'Initialize an instance of the connection
@@ -376,13 +376,13 @@ Public Class clsQuestionsCol
 
         'set select query given de params, 
         'also validate if need to filter only for interactive questions
-        If idSubtheme <> 0.0 Then
+        If idSubtheme <> "" AndAlso idSubtheme <> "0" Then
             wlSelectQry = wpSelectQryFilterSubtheme
             wlSelectQry = String.Format(wlSelectQry, ToIdList(idSubtheme))
 
             dbcmd = New OleDb.OleDbCommand(wlSelectQry, dbcon)
 
-        ElseIf idTheme <> 0.0 Then
+        ElseIf idTheme <> "" AndAlso idTheme <> "0" Then
             wlSelectQry = wpSelectQryFilterTheme
             wlSelectQry = String.Format(wlSelectQry, ToIdList(idTheme))
 
@@ -482,13 +482,13 @@ Public Class clsQuestionsCol
 
         'set select query given de params, 
         'also validate if need to filter only for interactive questions
-        If idSubtheme <> 0.0 Then
+        If idSubtheme <> "" AndAlso idSubtheme <> "0" Then
             wlSelectQry = wpSelectQryFilter2Subtheme
             wlSelectQry = String.Format(wlSelectQry, ToIdList(idSubtheme))
 
             dbcmd = New OleDb.OleDbCommand(wlSelectQry, dbcon)
 
-        ElseIf idTheme <> 0.0 Then
+        ElseIf idTheme <> "" AndAlso idTheme <> "0" Then
             wlSelectQry = wpSelectQryFilter2Theme
             wlSelectQry = String.Format(wlSelectQry, ToIdList(idTheme))
 
