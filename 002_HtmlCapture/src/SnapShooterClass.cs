@@ -17,6 +17,19 @@ namespace HtmlCapture
   public class SnapShooterClass : ISnapShooter2, SnapShooter, _ISnapShooterEvents_Event, ISnapShooter
   {
     /// <summary>
+    /// The events taken on from _ISnapShooterEvents_Event; its event provider serves them.
+    /// </summary>
+    public virtual extern event _ISnapShooterEvents_OnCompleteEventHandler OnComplete;
+
+    public virtual extern event _ISnapShooterEvents_OnErrorEventHandler OnError;
+
+    public virtual extern event _ISnapShooterEvents_OnStatusTextChangeEventHandler OnStatusTextChange;
+
+    public virtual extern event _ISnapShooterEvents_OnProgressChangeEventHandler OnProgressChange;
+
+    public virtual extern event _ISnapShooterEvents_OnDrawEventHandler OnDraw;
+
+    /// <summary>
     /// DispIds are how late-bound and scripting callers find each member. They must stay exactly as
     /// declared even where they look out of sequence (73 and 74 sit among the low numbers). The
     /// 100-range ids belong to the later members declared first in this class.
