@@ -173,26 +173,17 @@ namespace System.Data.OleDb
             Value = value;
         }
 
+        /// <summary>SQLite takes each value by its own type, so the OleDb type is not kept.</summary>
         public OleDbParameter(string name, OleDbType type)
         {
             ParameterName = name;
-            OleDbType = type;
         }
 
         public string ParameterName { get; set; }
 
-        public OleDbType? OleDbType { get; set; }
-
         public object Value { get; set; }
 
-        internal object SqliteValue()
-        {
-            if (Value == null)
-                return DBNull.Value;
-            if (OleDbType == System.Data.OleDb.OleDbType.Date && Value is string text)
-                return DateTime.Parse(text, CultureInfo.CurrentCulture);
-            return Value;
-        }
+        internal object SqliteValue() => Value ?? DBNull.Value;
     }
 
     public sealed class OleDbParameterCollection : List<OleDbParameter>
