@@ -27,7 +27,7 @@ Public Class clsClass
                                     " ,         [Location] " & _
                                     " ,         [OutOfUse] " & _
                                     " FROM      tblClass " & _
-                                    " WHERE     [idClass] = {0} "
+                                    " WHERE     [idClass] = ? "
 
 #End Region
 
@@ -144,10 +144,10 @@ Public Class clsClass
 
     Public Sub Load()
 
-        Dim str As String = String.Format(wpSelectQry, wpId.ToString)
         Dim cn As New OleDbConnection(clsGeneral.ConnectionString)
-        Dim cmd As New OleDbCommand(str, cn)
+        Dim cmd As New OleDbCommand(wpSelectQry, cn)
         Dim reader As OleDbDataReader
+        cmd.Parameters.AddWithValue("@Id", wpId)
 
         Try
             cn.Open()

@@ -65,7 +65,7 @@ Public Class clsExam
                                     " ,         [ReturnQuestion] " & _
                                     " ,         [Dummy03] " & _
                                     " FROM      tblExam " & _
-                                    " WHERE     [idExam] = {0} "
+                                    " WHERE     [idExam] = ? "
 
 #End Region
 
@@ -372,10 +372,10 @@ Public Class clsExam
 
     Public Sub Load()
 
-        Dim str As String = String.Format(wpSelectQry, wpId.ToString)
         Dim cn As New OleDbConnection(clsGeneral.ConnectionString)
-        Dim cmd As New OleDbCommand(str, cn)
+        Dim cmd As New OleDbCommand(wpSelectQry, cn)
         Dim reader As OleDbDataReader
+        cmd.Parameters.AddWithValue("@Id", wpId)
 
         Try
             cn.Open()

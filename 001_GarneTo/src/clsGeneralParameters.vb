@@ -18,7 +18,7 @@ Public Class clsGeneralParameters
                                     " ,         [ProportionAdvancedQuestions] " & _
                                     " ,         [ProportionComplexQuestions] " & _
                                     " FROM      tblGeneralParameters " & _
-                                    " WHERE     [Language] = {0} "
+                                    " WHERE     [Language] = ? "
 
 #End Region
 
@@ -65,10 +65,10 @@ Public Class clsGeneralParameters
 
     Public Sub Load(ByVal prmLanguage As UInt32)
 
-        Dim str As String = String.Format(wpSelectQry, prmLanguage.ToString)
         Dim cn As New OleDbConnection(clsGeneral.ConnectionString)
-        Dim cmd As New OleDbCommand(str, cn)
+        Dim cmd As New OleDbCommand(wpSelectQry, cn)
         Dim reader As OleDbDataReader
+        cmd.Parameters.AddWithValue("@Language", prmLanguage)
 
         Try
             cn.Open()

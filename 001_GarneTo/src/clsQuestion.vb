@@ -45,7 +45,7 @@ Public Class clsQuestion
                                     " ,         [OutOfUse] " & _
                                     " ,         [QuestionTime] " & _
                                     " FROM      tblQuestion " & _
-                                    " WHERE     [idQuestion] = {0} "
+                                    " WHERE     [idQuestion] = ? "
 
 #End Region
 
@@ -242,10 +242,10 @@ Public Class clsQuestion
 
     Public Sub Load()
 
-        Dim str As String = String.Format(wpSelectQry, wpId.ToString)
         Dim cn As New OleDbConnection(clsGeneral.ConnectionString)
-        Dim cmd As New OleDbCommand(str, cn)
+        Dim cmd As New OleDbCommand(wpSelectQry, cn)
         Dim reader As OleDbDataReader
+        cmd.Parameters.AddWithValue("@Id", wpId)
 
         Try
             cn.Open()
