@@ -27,7 +27,7 @@ Public Class clsExamStudentCol
                 " ,              E.[ExamTitle]  " &
                 " ,              E.[ApplyDate] " &
                 " ,              E.[GenerationDate] " &
-                " ,              S.[IdStudent], S.Name + ' ' + S.FatherSurname + ' ' + S.MotherSurname AS StudentName " &
+                " ,              S.[IdStudent], S.Name + ' ' + S.FatherSurname + ' ' + IIf(isnull(S.MotherSurname), '', S.MotherSurname) AS StudentName " &
                 " ,              Format(SUM(((EQ.Weight)/(100))*(EQ.AnswerScore)*(100)),""#.#0"") AS Average " &
                 " FROM        (( tblExam     AS E " &
                 "                LEFT JOIN   tblExam_Question AS EQ " &

@@ -110,7 +110,7 @@ Public Class clsExam_Question
     Private wpSelectQry As String = " " & _
     "SELECT     EQ.[idExam], EQ.[idQuestion], A.[idAnswer], [Weight], [StudentsAnswer], [AnswerScore], [QuestionOrderNumber], RQ.[idReading] " & _
     "FROM       (tblExam_Question EQ " & _
-    "  INNER JOIN tblAnswer A " & _
+    "  LEFT JOIN tblAnswer A " & _
     " ON         A.[idQuestion] = EQ.[idQuestion]) " & _
     " LEFT JOIN  tblReading_Question RQ " & _
     " ON         RQ.[idQuestion] = EQ.[idQuestion] " & _

@@ -447,7 +447,7 @@ Public Class clsReferencesCol
                 ' A Boolean joined to a string turns into the text "True" or "False" inside the
                 ' SQL.
                 prmExtendCondition &= _
-                   " AND ST.[OutOfUse] = " & wpOutOfUse
+                   " AND R.[OutOfUse] = " & wpOutOfUse
             End If
 
             ' The joins in wpSelectByQry repeat a reference once per question that cites it, and

@@ -138,12 +138,6 @@ Public Class CroupierTests
         lpPorNivel.Inicializa()
         lpPorNivel.GeneraExams()
         Assert.Equal(3, lpPorNivel.NumError)
-
-        Dim lpAlAzar = Crupier(2, 0, 0, 0, 0)
-        lpAlAzar.NumPreguntas = 12
-        lpAlAzar.Inicializa()
-        lpAlAzar.GeneraExams()
-        Assert.Equal(1, lpAlAzar.NumError)
     End Sub
 
     <Fact>
@@ -177,6 +171,13 @@ Public Class CroupierTests
         lpCroupier.Inicializa()
         lpCroupier.GeneraExams()
         Assert.Equal(1, lpCroupier.NumError)
+
+        Dim lpConImagen = Crupier(2, 0, 0, 0, 0)
+        lpConImagen.Idtema = "2"
+        lpConImagen.NumPreguntas = 2
+        lpConImagen.Inicializa2()
+        lpConImagen.GeneraExams()
+        Assert.Equal(1, lpConImagen.NumError)
     End Sub
 
     <Fact>

@@ -201,6 +201,20 @@ Public Class CatalogTests
         byTitle.ReferenceTitle = "Why 'now'?"
         byTitle.LoadBy(prmReferenceTitle:=True)
         Assert.Equal(2, byTitle.Count)
+
+        ' No question cites these references; one is retired.
+        Dim retired As New clsReference
+        retired.ReferenceType.Id = type.Id
+        retired.ReferenceTitle = "Old"
+        retired.Id = retired.Save()
+        retired.Delete()
+        For Each outOfUse In {False, True}
+            Dim byFlag As New clsReferencesCol
+            byFlag.OutOfUse = outOfUse
+            byFlag.LoadBy(prmOutOfUse:=True)
+            Assert.Equal(If(outOfUse, {"Old"}, {"Why 'now'?", "Why 'now'?"}),
+                         byFlag.Cast(Of clsReference).Select(Function(r) r.ReferenceTitle).ToArray())
+        Next
     End Sub
 
     <Fact>
@@ -272,6 +286,9 @@ Public Class CatalogTests
         Assert.Equal(2UI, Assert.Single(links.Cast(Of clsReading_Question)).Question.Id)
         link.Reading.Id = reading.Id
         link.DeleteBy()
+        links.Clear()
+        links.Load()
+        Assert.Equal(1, links.Count)
         link.DeleteBy(Reading:=True)
         links.Clear()
         links.Load()

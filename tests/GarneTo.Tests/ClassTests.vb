@@ -30,6 +30,7 @@ Public Class ClassTests
         NewClass("Algebra A", New Date(2026, 2, 1))
         NewClass("Algebra B", New Date(2026, 8, 1))
         NewClass("History", New Date(2026, 2, 1))
+        NewClass("Algebra C", New Date(2026, 2, 1), outOfUse:=True)
 
         Dim classes As New clsClassesCol
         classes.ClassName = "algebra"

@@ -104,6 +104,9 @@ Public Class PeopleTests
         Dim owners As New clsOwnersCol
         owners.Load()
         Assert.Equal(1UI, Assert.Single(owners.Cast(Of clsOwners)).OwnerKey.Id)
+        loaded.Name = "Marta"
+        loaded.Update()
+        Assert.StartsWith("Marta Gomez", CStr(Scalar("SELECT [Name] AS value FROM tblOwners")))
     End Sub
 
     <Fact>
@@ -144,6 +147,11 @@ Public Class PeopleTests
         byName.Visible = True
         byName.LoadBy(_Name:=True, _Visible:=True)
         Assert.Equal(2UI, Assert.Single(byName.Cast(Of clsOwners)).OwnerKey.Id)
+        Exec("INSERT INTO tblAppointments ([OwnerKey]) VALUES (1)")
+        Exec("INSERT INTO tblAppointments ([OwnerKey]) VALUES (2)")
+        byName.Cast(Of clsOwners).Single().Delete()
+        Assert.Equal(1L, Scalar("SELECT [OwnerKey] AS value FROM tblAppointments"))
+        Assert.Equal(1L, Scalar("SELECT COUNT(*) AS value FROM tblAppointments"))
     End Sub
 
 End Class

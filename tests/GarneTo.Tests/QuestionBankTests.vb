@@ -24,33 +24,23 @@ Public Class QuestionBankTests
     End Function
 
     <Fact>
-    Public Sub J9_LoadFilterTakesAListOfSubthemes()
-        Dim first = NewQuestion(idTheme, idEquations, 1)
-        Dim second = NewQuestion(idTheme, idGraphs, 2)
-        NewQuestion(idTheme, NewSubtheme(idTheme, "Matrices"), 2)
-
-        Dim questions As New clsQuestionsCol
-        questions.LoadFilter(idSubject, "0", "(" & idEquations & ", " & idGraphs & ")")
-        Assert.Equal({first, second}, Ids(questions))
-        Assert.Equal(idGraphs, questions.Cast(Of clsQuestion).Single(Function(q) q.Id = second).Subtheme.Id)
-    End Sub
-
-    <Fact>
     Public Sub J9_LoadFilterNarrowsFromSubjectToThemeToSubtheme()
         Dim inEquations = NewQuestion(idTheme, idEquations, 1)
         Dim inGraphs = NewQuestion(idTheme, idGraphs, 1)
         Dim inGeometry = NewQuestion(NewTheme(idSubject, "Geometry"), 0, 1)
         NewQuestion(NewTheme(NewSubject("Art"), "Painting"), 0, 1)
+        Dim inMatrices = NewQuestion(idTheme, NewSubtheme(idTheme, "Matrices"), 1)
 
         Dim bySubject As New clsQuestionsCol
         bySubject.LoadFilter(idSubject, "", "")
-        Assert.Equal({inEquations, inGraphs, inGeometry}, Ids(bySubject))
+        Assert.Equal({inEquations, inGraphs, inGeometry, inMatrices}, Ids(bySubject))
         Dim byTheme As New clsQuestionsCol
         byTheme.LoadFilter(idSubject, idTheme.ToString, "0")
-        Assert.Equal({inEquations, inGraphs}, Ids(byTheme))
+        Assert.Equal({inEquations, inGraphs, inMatrices}, Ids(byTheme))
         Dim bySubtheme As New clsQuestionsCol
-        bySubtheme.LoadFilter(idSubject, idTheme.ToString, idGraphs.ToString)
-        Assert.Equal({inGraphs}, Ids(bySubtheme))
+        bySubtheme.LoadFilter(idSubject, idTheme.ToString, "(" & idEquations & ", " & idGraphs & ")")
+        Assert.Equal({inEquations, inGraphs}, Ids(bySubtheme))
+        Assert.Equal(idGraphs, bySubtheme.Cast(Of clsQuestion).Single(Function(q) q.Id = inGraphs).Subtheme.Id)
     End Sub
 
     <Fact>
@@ -97,20 +87,25 @@ Public Class QuestionBankTests
     End Sub
 
     <Fact>
-    Public Sub J10_StatusBarCountsATheme()
+    Public Sub J10_StatusBarCountsAThemeAndASubtheme()
         For Each level In {1, 1, 2, 4}
             NewQuestion(idTheme, idEquations, level)
         Next
+        NewQuestion(idTheme, idGraphs, 2)
         NewQuestion(NewTheme(idSubject, "Geometry"), 0, 3)
 
         Dim status As New clsStatusBar
         status.IdSubject = idSubject
         status.IdTheme = {idTheme}
         status.Load_StatusTheme()
-        Assert.Equal(4, status.ThemeTotalQuestions)
-        Assert.Equal({2L, 1L, 0L, 1L}, {status.BasicQuestions_Theme, status.IntermediateQuestions_Theme, status.AdvancedQuestions_Theme, status.ComplexQuestions_Theme})
+        Assert.Equal(5, status.ThemeTotalQuestions)
+        Assert.Equal({2L, 2L, 0L, 1L}, {status.BasicQuestions_Theme, status.IntermediateQuestions_Theme, status.AdvancedQuestions_Theme, status.ComplexQuestions_Theme})
+        status.IdSubtheme = {idGraphs}
+        status.Load_StatusSubtheme()
+        Assert.Equal(1, status.SubthemeTotalQuestions)
+        Assert.Equal({0L, 1L, 0L, 0L}, {status.BasicQuestions_Subtheme, status.IntermediateQuestions_Subtheme, status.AdvancedQuestions_Subtheme, status.ComplexQuestions_Subtheme})
         status.Load_StatusSubject2()
-        Assert.Equal(5, status.SubjectTotalQuestions)
+        Assert.Equal(6, status.SubjectTotalQuestions)
         Assert.Equal(1, status.AdvancedQuestions_Subject)
     End Sub
 
