@@ -99,11 +99,11 @@ namespace HtmlCapture
       }
     }
 
-    private void Remove(Func<_ISnapShooterEvents_SinkHelper, bool> holds)
+    private void Remove(Delegate value, Func<_ISnapShooterEvents_SinkHelper, Delegate> held)
     {
       lock (this)
       {
-        var helper = m_aEventSinkHelpers.Find(h => holds(h));
+        var helper = value == null ? null : m_aEventSinkHelpers.Find(h => held(h) == value);
         if (helper == null)
           return;
         m_aEventSinkHelpers.Remove(helper);
@@ -114,31 +114,31 @@ namespace HtmlCapture
     public event _ISnapShooterEvents_OnCompleteEventHandler OnComplete
     {
       add => Add(h => h.m_OnCompleteDelegate = value);
-      remove => Remove(h => h.m_OnCompleteDelegate == value);
+      remove => Remove(value, h => h.m_OnCompleteDelegate);
     }
 
     public event _ISnapShooterEvents_OnErrorEventHandler OnError
     {
       add => Add(h => h.m_OnErrorDelegate = value);
-      remove => Remove(h => h.m_OnErrorDelegate == value);
+      remove => Remove(value, h => h.m_OnErrorDelegate);
     }
 
     public event _ISnapShooterEvents_OnStatusTextChangeEventHandler OnStatusTextChange
     {
       add => Add(h => h.m_OnStatusTextChangeDelegate = value);
-      remove => Remove(h => h.m_OnStatusTextChangeDelegate == value);
+      remove => Remove(value, h => h.m_OnStatusTextChangeDelegate);
     }
 
     public event _ISnapShooterEvents_OnProgressChangeEventHandler OnProgressChange
     {
       add => Add(h => h.m_OnProgressChangeDelegate = value);
-      remove => Remove(h => h.m_OnProgressChangeDelegate == value);
+      remove => Remove(value, h => h.m_OnProgressChangeDelegate);
     }
 
     public event _ISnapShooterEvents_OnDrawEventHandler OnDraw
     {
       add => Add(h => h.m_OnDrawDelegate = value);
-      remove => Remove(h => h.m_OnDrawDelegate == value);
+      remove => Remove(value, h => h.m_OnDrawDelegate);
     }
 
     /// <summary>Unadvises every sink helper still connected.</summary>

@@ -43,6 +43,14 @@ namespace HtmlCapture.StandIn
           return null;
         case "SetRegInfo":
           return null;
+        case "SetCookies":
+          options["Cookies"] = new[] { args[1] };
+          return null;
+        case "SetReserved":
+          options["Reserved " + args[0]] = new[] { args[1] };
+          return null;
+        case "GetReserved":
+          return options.TryGetValue("Reserved " + args[0], out object[] reserved) ? reserved[0] : null;
       }
       if (name.StartsWith("Set", StringComparison.Ordinal))
       {

@@ -89,12 +89,23 @@ public class EventProviderTests
     provider.OnProgressChange += handler;
     provider.OnProgressChange += p => second++;
 
-    provider.OnProgressChange -= handler;
-    foreach (var sink in component.Sinks.Values)
-      sink.OnProgressChange(100);
+    int completed = 0;
+    provider.OnComplete += r => completed++;
 
-    Assert.Single(component.Sinks);
+    provider.OnProgressChange -= handler;
+    // Removing null, or a handler never added, changes nothing.
+    provider.OnError -= null;
+    provider.OnProgressChange -= null;
+    provider.OnComplete -= r => completed++;
+    foreach (var sink in component.Sinks.Values)
+    {
+      sink.OnProgressChange(100);
+      sink.OnComplete(HtmlCaptureResult.HCR_SUCCESS);
+    }
+
+    Assert.Equal(2, component.Sinks.Count);
     Assert.Equal(0, first);
     Assert.Equal(1, second);
+    Assert.Equal(1, completed);
   }
 }
