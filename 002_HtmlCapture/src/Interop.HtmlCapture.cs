@@ -12,130 +12,6 @@ namespace HtmlCapture
     public interface ISnapShooter2
     {
         /// <summary>
-        /// The CLR binds the methods of this imported interface by their order in the vtable, not
-        /// by DispId. These members must stay in the declared order, even though 101–128 come
-        /// before the lower IDs. Reordering, inserting or removing a member calls the wrong native
-        /// slot.
-        /// </summary>
-        [DispId(101)]
-        void SetRenderingEngine([In, MarshalAs(UnmanagedType.BStr)] string strEngine);
-
-        /// <summary>
-        /// Each DispId must match the type library, because late-bound callers on the dual
-        /// interface dispatch by these numbers.
-        /// </summary>
-        [DispId(102)]
-        [return: MarshalAs(UnmanagedType.BStr)]
-        string GetRenderingEngine();
-
-        [DispId(103)]
-        void SetReferer([In, MarshalAs(UnmanagedType.BStr)] string strReferer);
-
-        [DispId(104)]
-        [return: MarshalAs(UnmanagedType.BStr)]
-        string GetReferer();
-
-        [DispId(105)]
-        void SetUserAgent([In, MarshalAs(UnmanagedType.BStr)] string strUserAgent);
-
-        [DispId(106)]
-        [return: MarshalAs(UnmanagedType.BStr)]
-        string GetUserAgent();
-
-        [DispId(107)]
-        void SetCustomHeaders([In, MarshalAs(UnmanagedType.BStr)] string strHeaders);
-
-        [DispId(108)]
-        [return: MarshalAs(UnmanagedType.BStr)]
-        string GetCustomHeaders();
-
-        /// <summary>
-        /// The username and password go to the native side as separate BSTRs.
-        /// </summary>
-        [DispId(109)]
-        void SetAccessCredential([In, MarshalAs(UnmanagedType.BStr)] string strUserName, [In, MarshalAs(UnmanagedType.BStr)] string strPassword);
-
-        /// <summary>
-        /// The marshaler turns the returned BSTRs into managed strings and frees the native copies.
-        /// </summary>
-        [DispId(110)]
-        void GetAccessCredential([MarshalAs(UnmanagedType.BStr)] out string strUserName, [MarshalAs(UnmanagedType.BStr)] out string strPassword);
-
-        /// <summary>
-        /// The port is passed as a 32-bit int.
-        /// </summary>
-        [DispId(111)]
-        void SetProxy([In, MarshalAs(UnmanagedType.BStr)] string strHost, [In] int nPort, [In, MarshalAs(UnmanagedType.BStr)] string strUserName, [In, MarshalAs(UnmanagedType.BStr)] string strPassword);
-
-        [DispId(112)]
-        void GetProxy([MarshalAs(UnmanagedType.BStr)] out string strHost, out int nPort, [MarshalAs(UnmanagedType.BStr)] out string strUserName, [MarshalAs(UnmanagedType.BStr)] out string strPassword);
-
-        [DispId(113)]
-        void SetMargins([In] int nLeft, [In] int nTop, [In] int nRight, [In] int nBottom);
-
-        [DispId(114)]
-        void GetMargins(out int nLeft, out int nTop, out int nRight, out int nBottom);
-
-        /// <summary>
-        /// Each channel is a byte, so every component is limited to 0–255.
-        /// </summary>
-        [DispId(115)]
-        void SetMarginColor([In] byte nRed, [In] byte nGreen, [In] byte nBlue);
-
-        [DispId(116)]
-        void GetMarginColor(out byte nRed, out byte nGreen, out byte nBlue);
-
-        [DispId(117)]
-        void CreatePDF([In, MarshalAs(UnmanagedType.BStr)] string strFileName);
-
-        [DispId(118)]
-        void AddImageToPDF();
-
-        [DispId(119)]
-        void ClosePDF();
-
-        [DispId(120)]
-        void CreateTiff([In, MarshalAs(UnmanagedType.BStr)] string strFileName);
-
-        /// <summary>
-        /// A bool parameter on a COM interface marshals as VARIANT_BOOL by default. It tells the
-        /// native side whether this page ends the TIFF.
-        /// </summary>
-        [DispId(121)]
-        void AddImageToTiff([In] bool bLastPage);
-
-        [DispId(122)]
-        void CloseTiff();
-
-        [DispId(123)]
-        void ClearCustomCookies();
-
-        [DispId(124)]
-        [return: MarshalAs(UnmanagedType.BStr)]
-        string SaveOptions();
-
-        [DispId(125)]
-        void RestoreOptions([In, MarshalAs(UnmanagedType.BStr)] string strOptions);
-
-        /// <summary>
-        /// The native VARIANT comes back as an object, so callers must cast or test the runtime
-        /// type themselves.
-        /// </summary>
-        [DispId(126)]
-        [return: MarshalAs(UnmanagedType.Struct)]
-        object GetAttributeValue([In, MarshalAs(UnmanagedType.BStr)] string strName);
-
-        /// <summary>
-        /// The fit mode crosses as the underlying integer of HtmlCaptureThumbFitMode, so enum
-        /// members must keep their native values.
-        /// </summary>
-        [DispId(127)]
-        void SetThumbSize2([In] int nWidth, [In] int nHeight, [In] HtmlCaptureThumbFitMode nFitMode);
-
-        [DispId(128)]
-        void GetThumbSize2(out int pWidth, out int pHeight, out HtmlCaptureThumbFitMode pFitMode);
-
-        /// <summary>
         /// The result is an enum whose numeric values must match the native result codes.
         /// </summary>
         [DispId(1)]
@@ -398,5 +274,129 @@ namespace HtmlCapture
 
         [DispId(0x48)]
         void SetPostData([In, MarshalAs(UnmanagedType.BStr)] string strPostData);
+
+        /// <summary>
+        /// The CLR binds the methods of this imported interface by their order in the vtable, not
+        /// by DispId. The vtable holds the members inherited from ISnapShooter first, in its order,
+        /// so 101–128 follow them here. Reordering, inserting or removing a member calls the wrong
+        /// native slot.
+        /// </summary>
+        [DispId(101)]
+        void SetRenderingEngine([In, MarshalAs(UnmanagedType.BStr)] string strEngine);
+
+        /// <summary>
+        /// Each DispId must match the type library, because late-bound callers on the dual
+        /// interface dispatch by these numbers.
+        /// </summary>
+        [DispId(102)]
+        [return: MarshalAs(UnmanagedType.BStr)]
+        string GetRenderingEngine();
+
+        [DispId(103)]
+        void SetReferer([In, MarshalAs(UnmanagedType.BStr)] string strReferer);
+
+        [DispId(104)]
+        [return: MarshalAs(UnmanagedType.BStr)]
+        string GetReferer();
+
+        [DispId(105)]
+        void SetUserAgent([In, MarshalAs(UnmanagedType.BStr)] string strUserAgent);
+
+        [DispId(106)]
+        [return: MarshalAs(UnmanagedType.BStr)]
+        string GetUserAgent();
+
+        [DispId(107)]
+        void SetCustomHeaders([In, MarshalAs(UnmanagedType.BStr)] string strHeaders);
+
+        [DispId(108)]
+        [return: MarshalAs(UnmanagedType.BStr)]
+        string GetCustomHeaders();
+
+        /// <summary>
+        /// The username and password go to the native side as separate BSTRs.
+        /// </summary>
+        [DispId(109)]
+        void SetAccessCredential([In, MarshalAs(UnmanagedType.BStr)] string strUserName, [In, MarshalAs(UnmanagedType.BStr)] string strPassword);
+
+        /// <summary>
+        /// The marshaler turns the returned BSTRs into managed strings and frees the native copies.
+        /// </summary>
+        [DispId(110)]
+        void GetAccessCredential([MarshalAs(UnmanagedType.BStr)] out string strUserName, [MarshalAs(UnmanagedType.BStr)] out string strPassword);
+
+        /// <summary>
+        /// The port is passed as a 32-bit int.
+        /// </summary>
+        [DispId(111)]
+        void SetProxy([In, MarshalAs(UnmanagedType.BStr)] string strHost, [In] int nPort, [In, MarshalAs(UnmanagedType.BStr)] string strUserName, [In, MarshalAs(UnmanagedType.BStr)] string strPassword);
+
+        [DispId(112)]
+        void GetProxy([MarshalAs(UnmanagedType.BStr)] out string strHost, out int nPort, [MarshalAs(UnmanagedType.BStr)] out string strUserName, [MarshalAs(UnmanagedType.BStr)] out string strPassword);
+
+        [DispId(113)]
+        void SetMargins([In] int nLeft, [In] int nTop, [In] int nRight, [In] int nBottom);
+
+        [DispId(114)]
+        void GetMargins(out int nLeft, out int nTop, out int nRight, out int nBottom);
+
+        /// <summary>
+        /// Each channel is a byte, so every component is limited to 0–255.
+        /// </summary>
+        [DispId(115)]
+        void SetMarginColor([In] byte nRed, [In] byte nGreen, [In] byte nBlue);
+
+        [DispId(116)]
+        void GetMarginColor(out byte nRed, out byte nGreen, out byte nBlue);
+
+        [DispId(117)]
+        void CreatePDF([In, MarshalAs(UnmanagedType.BStr)] string strFileName);
+
+        [DispId(118)]
+        void AddImageToPDF();
+
+        [DispId(119)]
+        void ClosePDF();
+
+        [DispId(120)]
+        void CreateTiff([In, MarshalAs(UnmanagedType.BStr)] string strFileName);
+
+        /// <summary>
+        /// A bool parameter on a COM interface marshals as VARIANT_BOOL by default. It tells the
+        /// native side whether this page ends the TIFF.
+        /// </summary>
+        [DispId(121)]
+        void AddImageToTiff([In] bool bLastPage);
+
+        [DispId(122)]
+        void CloseTiff();
+
+        [DispId(123)]
+        void ClearCustomCookies();
+
+        [DispId(124)]
+        [return: MarshalAs(UnmanagedType.BStr)]
+        string SaveOptions();
+
+        [DispId(125)]
+        void RestoreOptions([In, MarshalAs(UnmanagedType.BStr)] string strOptions);
+
+        /// <summary>
+        /// The native VARIANT comes back as an object, so callers must cast or test the runtime
+        /// type themselves.
+        /// </summary>
+        [DispId(126)]
+        [return: MarshalAs(UnmanagedType.Struct)]
+        object GetAttributeValue([In, MarshalAs(UnmanagedType.BStr)] string strName);
+
+        /// <summary>
+        /// The fit mode crosses as the underlying integer of HtmlCaptureThumbFitMode, so enum
+        /// members must keep their native values.
+        /// </summary>
+        [DispId(127)]
+        void SetThumbSize2([In] int nWidth, [In] int nHeight, [In] HtmlCaptureThumbFitMode nFitMode);
+
+        [DispId(128)]
+        void GetThumbSize2(out int pWidth, out int pHeight, out HtmlCaptureThumbFitMode pFitMode);
     }
 }

@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using System.Runtime.InteropServices.ComTypes;
 using HtmlCapture;
 using Xunit;
@@ -107,5 +108,14 @@ public class EventProviderTests
     Assert.Equal(0, first);
     Assert.Equal(1, second);
     Assert.Equal(1, completed);
+  }
+
+  [Fact]
+  public void ISnapShooter2KeepsTheInheritedSlotsFirst()
+  {
+    // An early-bound call goes by vtable slot, and the slots follow the declaration order.
+    string[] Names(Type t) => t.GetMethods().OrderBy(m => m.MetadataToken).Select(m => m.Name).ToArray();
+    var inherited = Names(typeof(ISnapShooter));
+    Assert.Equal(inherited, Names(typeof(ISnapShooter2)).Take(inherited.Length));
   }
 }
