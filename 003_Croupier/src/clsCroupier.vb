@@ -205,6 +205,7 @@ Public Class clsCroupier
 
         ' Totalizador de preguntas disponibles
         wpTotalPreguntasDisponibles = 0
+        ReDim waPreguntasDisponibles(-1)
 
         ' Valida los datos a trabajar
 
@@ -282,24 +283,26 @@ Public Class clsCroupier
         lpComando.Connection = lpConexion
 
         lpLector = lpComando.ExecuteReader
-        Do While lpLector.Read
+        Try
+            Do While lpLector.Read
 
-            wpTotalPreguntasDisponibles = wpTotalPreguntasDisponibles + 1
-            ' The count restarts at 0 on each load and ReDim Preserve grows the array one row at a
-            ' time from there. A load with at least one row therefore ends with exactly its own
-            ' rows, each starting unused.
-            ReDim Preserve waPreguntasDisponibles(wpTotalPreguntasDisponibles - 1)
+                wpTotalPreguntasDisponibles = wpTotalPreguntasDisponibles + 1
+                ' The count and the array restart empty on each load and ReDim Preserve grows the
+                ' array one row at a time from there, so a load ends with exactly its own rows, each
+                ' starting unused.
+                ReDim Preserve waPreguntasDisponibles(wpTotalPreguntasDisponibles - 1)
 
-            waPreguntasDisponibles(wpTotalPreguntasDisponibles - 1).Examen = 0
-            waPreguntasDisponibles(wpTotalPreguntasDisponibles - 1).idQuestion = lpLector.Item("IdQuestion")
-            waPreguntasDisponibles(wpTotalPreguntasDisponibles - 1).ComplexityLevel = lpLector.Item("ComplexityLevel")
-            waPreguntasDisponibles(wpTotalPreguntasDisponibles - 1).ObligatedInclusion = lpLector.Item("ObligatedInclusion")
-            waPreguntasDisponibles(wpTotalPreguntasDisponibles - 1).AllReadyUsedInExam = False
+                waPreguntasDisponibles(wpTotalPreguntasDisponibles - 1).Examen = 0
+                waPreguntasDisponibles(wpTotalPreguntasDisponibles - 1).idQuestion = lpLector.Item("IdQuestion")
+                waPreguntasDisponibles(wpTotalPreguntasDisponibles - 1).ComplexityLevel = lpLector.Item("ComplexityLevel")
+                waPreguntasDisponibles(wpTotalPreguntasDisponibles - 1).ObligatedInclusion = lpLector.Item("ObligatedInclusion")
+                waPreguntasDisponibles(wpTotalPreguntasDisponibles - 1).AllReadyUsedInExam = False
 
-        Loop
-
-        lpLector.Close()
-        lpConexion.Close()
+            Loop
+        Finally
+            lpLector.Close()
+            lpConexion.Close()
+        End Try
 
         wpResultado = lpResultado
 
@@ -319,6 +322,7 @@ Public Class clsCroupier
         Dim lpIdPregunta As Int32
 
         wpIndiceResultado = 0
+        wpNumError = 0
 
 
         Select Case wpMetodo
@@ -655,6 +659,7 @@ Public Class clsCroupier
 
         ' Totalizador de preguntas disponibles
         wpTotalPreguntasDisponibles = 0
+        ReDim waPreguntasDisponibles(-1)
 
         ' Valida los datos a trabajar
 
@@ -724,40 +729,42 @@ Public Class clsCroupier
         lpComando.Connection = lpConexion
 
         lpLector = lpComando.ExecuteReader
-        Do While lpLector.Read
-            ' EVALUAR SI LA PREGUNTA INCLUIYE IMAGENES
-            If Not lpLector.Item("IncludesImage") Then
+        Try
+            Do While lpLector.Read
+                ' EVALUAR SI LA PREGUNTA INCLUIYE IMAGENES
+                If Not lpLector.Item("IncludesImage") Then
 
-                ' A question that claims no image is taken as is.
-                wpTotalPreguntasDisponibles = wpTotalPreguntasDisponibles + 1
-                ReDim Preserve waPreguntasDisponibles(wpTotalPreguntasDisponibles - 1)
+                    ' A question that claims no image is taken as is.
+                    wpTotalPreguntasDisponibles = wpTotalPreguntasDisponibles + 1
+                    ReDim Preserve waPreguntasDisponibles(wpTotalPreguntasDisponibles - 1)
 
-                waPreguntasDisponibles(wpTotalPreguntasDisponibles - 1).Examen = 0
-                waPreguntasDisponibles(wpTotalPreguntasDisponibles - 1).idQuestion = lpLector.Item("IdQuestion")
-                waPreguntasDisponibles(wpTotalPreguntasDisponibles - 1).ComplexityLevel = lpLector.Item("ComplexityLevel")
-                waPreguntasDisponibles(wpTotalPreguntasDisponibles - 1).ObligatedInclusion = lpLector.Item("ObligatedInclusion")
-                waPreguntasDisponibles(wpTotalPreguntasDisponibles - 1).AllReadyUsedInExam = False
+                    waPreguntasDisponibles(wpTotalPreguntasDisponibles - 1).Examen = 0
+                    waPreguntasDisponibles(wpTotalPreguntasDisponibles - 1).idQuestion = lpLector.Item("IdQuestion")
+                    waPreguntasDisponibles(wpTotalPreguntasDisponibles - 1).ComplexityLevel = lpLector.Item("ComplexityLevel")
+                    waPreguntasDisponibles(wpTotalPreguntasDisponibles - 1).ObligatedInclusion = lpLector.Item("ObligatedInclusion")
+                    waPreguntasDisponibles(wpTotalPreguntasDisponibles - 1).AllReadyUsedInExam = False
 
-            Else
-                ' A question that claims an image is kept only when Media is present and ends in
-                ' an image extension. Otherwise it is left out of the candidates.
-                If Not IsDBNull(lpLector.Item("Media")) Then
-                    If EsArchivoDeImagen(lpLector.Item("Media")) Then
-                        wpTotalPreguntasDisponibles = wpTotalPreguntasDisponibles + 1
-                        ReDim Preserve waPreguntasDisponibles(wpTotalPreguntasDisponibles - 1)
+                Else
+                    ' A question that claims an image is kept only when Media is present and ends in
+                    ' an image extension. Otherwise it is left out of the candidates.
+                    If Not IsDBNull(lpLector.Item("Media")) Then
+                        If EsArchivoDeImagen(lpLector.Item("Media")) Then
+                            wpTotalPreguntasDisponibles = wpTotalPreguntasDisponibles + 1
+                            ReDim Preserve waPreguntasDisponibles(wpTotalPreguntasDisponibles - 1)
 
-                        waPreguntasDisponibles(wpTotalPreguntasDisponibles - 1).Examen = 0
-                        waPreguntasDisponibles(wpTotalPreguntasDisponibles - 1).idQuestion = lpLector.Item("IdQuestion")
-                        waPreguntasDisponibles(wpTotalPreguntasDisponibles - 1).ComplexityLevel = lpLector.Item("ComplexityLevel")
-                        waPreguntasDisponibles(wpTotalPreguntasDisponibles - 1).ObligatedInclusion = lpLector.Item("ObligatedInclusion")
-                        waPreguntasDisponibles(wpTotalPreguntasDisponibles - 1).AllReadyUsedInExam = False
+                            waPreguntasDisponibles(wpTotalPreguntasDisponibles - 1).Examen = 0
+                            waPreguntasDisponibles(wpTotalPreguntasDisponibles - 1).idQuestion = lpLector.Item("IdQuestion")
+                            waPreguntasDisponibles(wpTotalPreguntasDisponibles - 1).ComplexityLevel = lpLector.Item("ComplexityLevel")
+                            waPreguntasDisponibles(wpTotalPreguntasDisponibles - 1).ObligatedInclusion = lpLector.Item("ObligatedInclusion")
+                            waPreguntasDisponibles(wpTotalPreguntasDisponibles - 1).AllReadyUsedInExam = False
+                        End If
                     End If
                 End If
-            End If
-        Loop
-
-        lpLector.Close()
-        lpConexion.Close()
+            Loop
+        Finally
+            lpLector.Close()
+            lpConexion.Close()
+        End Try
 
         wpResultado = lpResultado
 

@@ -138,6 +138,13 @@ Public Class CroupierTests
         lpPorNivel.Inicializa()
         lpPorNivel.GeneraExams()
         Assert.Equal(3, lpPorNivel.NumError)
+
+        ' A reload for a theme with no questions keeps nothing of the last load.
+        lpPorNivel.Idtema = "3"
+        lpPorNivel.Inicializa()
+        lpPorNivel.GeneraExams()
+        Assert.Equal(1, lpPorNivel.NumError)
+        Assert.Equal("", lpPorNivel.Resultado)
     End Sub
 
     <Fact>
