@@ -276,8 +276,8 @@ Public Class clsAnswer
 
     ''' <summary>
     ''' Looks the answer up by its exact stored text, with single quotes doubled for the SQL
-    ''' literal. Unlike Load, this also sets Id. If nothing matches, all fields, Id included, stay
-    ''' as they were.
+    ''' literal and "+" encoded as Save stores it. Unlike Load, this also sets Id. If nothing
+    ''' matches, all fields, Id included, stay as they were.
     ''' </summary>
     Public Sub LoadBy(ByVal prmAnswerText As String)
 
@@ -290,7 +290,7 @@ Public Class clsAnswer
         Dim lclQry As String = ""
 
         Try
-            prmAnswerText = prmAnswerText.Replace("'", "''")
+            prmAnswerText = prmAnswerText.Replace("'", "''").Replace("+", "&plus;")
             lclWhere &= " AND AnswerText = '" & prmAnswerText & "'"
 
             lclQry = wpSelectBy
@@ -329,10 +329,10 @@ Public Class clsAnswer
         Catch ex As Exception
             If Not Rdr Is Nothing Then Rdr.Close()
             Rdr = Nothing
-            Cmd.Dispose()
+            If Cmd IsNot Nothing Then Cmd.Dispose()
             Cmd = Nothing
-            If Cnx.State = ConnectionState.Open Then Cnx.Close()
-            Cnx.Dispose()
+            If Cnx IsNot Nothing AndAlso Cnx.State = ConnectionState.Open Then Cnx.Close()
+            If Cnx IsNot Nothing Then Cnx.Dispose()
             Cnx = Nothing
 
             Throw New Exception(Me.GetType().ToString & ".LoadBy: " & ex.Message, ex)
@@ -354,7 +354,7 @@ Public Class clsAnswer
         Dim lclQry As String = ""
 
         Try
-            prmAnswerText = prmAnswerText.Replace("'", "''")
+            prmAnswerText = prmAnswerText.Replace("'", "''").Replace("+", "&plus;")
             lclWhere &= " AND AnswerText = '" & prmAnswerText & "' AND idQuestion = " & prmidQuestion
 
             lclQry = wpSelectBy
@@ -393,10 +393,10 @@ Public Class clsAnswer
         Catch ex As Exception
             If Not Rdr Is Nothing Then Rdr.Close()
             Rdr = Nothing
-            Cmd.Dispose()
+            If Cmd IsNot Nothing Then Cmd.Dispose()
             Cmd = Nothing
-            If Cnx.State = ConnectionState.Open Then Cnx.Close()
-            Cnx.Dispose()
+            If Cnx IsNot Nothing AndAlso Cnx.State = ConnectionState.Open Then Cnx.Close()
+            If Cnx IsNot Nothing Then Cnx.Dispose()
             Cnx = Nothing
             Throw New Exception(Me.GetType().ToString & ".LoadBy: " & ex.Message, ex)
 

@@ -259,6 +259,8 @@ Public Class clsAnswersCol
     ''' Loads the answers of every question id in the list, whether or not they are in use.
     ''' </summary>
     Public Sub LoadByidQuestionList(ByVal prmidsQuestions As System.Collections.ArrayList)
+        ' An empty list loads nothing, since an empty In list is not valid SQL.
+        If prmidsQuestions.Count = 0 Then Exit Sub
         Dim SqlWhere As String = " Q.[idQuestion] In ("
         Dim Answer As clsAnswer = Nothing
         Dim selectQuery As String = ""
@@ -274,7 +276,7 @@ Public Class clsAnswersCol
                 ' rewrapped by the Catch below.
                 SqlWhere &= CLng(idQuestion) & ", "
             Next
-            ' Expects at least one id. Trim drops the trailing space and Remove drops the last
+            ' Trim drops the trailing space and Remove drops the last
             ' character, which is then the trailing comma. For ids 3 and 7, " Q.[idQuestion] In
             ' (3, 7, " becomes "Q.[idQuestion] In (3, 7" before the closing parenthesis is added.
             SqlWhere = Trim(SqlWhere).Remove(Len(Trim(SqlWhere)) - 1)
@@ -321,10 +323,10 @@ Public Class clsAnswersCol
             If Reader IsNot Nothing Then Reader.Close()
             Reader = Nothing
 
-            Command.Dispose()
+            If Command IsNot Nothing Then Command.Dispose()
             Command = Nothing
 
-            If connection.State = ConnectionState.Open Then connection.Close()
+            If connection IsNot Nothing AndAlso connection.State = ConnectionState.Open Then connection.Close()
             connection = Nothing
             Throw New Exception(Me.GetType.ToString & ".LoadByidQuestionList: " & ex.Message, ex)
         End Try
@@ -353,7 +355,7 @@ Public Class clsAnswersCol
             Command.CommandType = System.Data.CommandType.Text
             ' OLE DB matches ? markers by position, not by name. This value binds to the only ? in
             ' the condition, and any marker added later must follow the same order.
-            Command.Parameters.AddWithValue("?", prmAnswerText)
+            Command.Parameters.AddWithValue("?", prmAnswerText.Replace("+", "&plus;"))
             Connection.Open()
             Reader = Command.ExecuteReader()
 
@@ -383,10 +385,10 @@ Public Class clsAnswersCol
         Catch ex As Exception
             If Reader IsNot Nothing Then Reader.Close()
             Reader = Nothing
-            Command.Dispose()
+            If Command IsNot Nothing Then Command.Dispose()
             Command = Nothing
-            If Connection.State = ConnectionState.Open Then Connection.Close()
-            Connection.Dispose()
+            If Connection IsNot Nothing AndAlso Connection.State = ConnectionState.Open Then Connection.Close()
+            If Connection IsNot Nothing Then Connection.Dispose()
             Connection = Nothing
             Throw New Exception(Me.GetType.ToString & ".LoadBy: " & ex.Message, ex)
         End Try
@@ -414,7 +416,7 @@ Public Class clsAnswersCol
             Connection = New OleData.OleDbConnection(clsGeneral.ConnectionString)
             Command = New OleData.OleDbCommand(SelectQuery, Connection)
             Command.CommandType = System.Data.CommandType.Text
-            Command.Parameters.AddWithValue("?", prmAnswerText)
+            Command.Parameters.AddWithValue("?", prmAnswerText.Replace("+", "&plus;"))
             Connection.Open()
             Reader = Command.ExecuteReader()
 
@@ -444,10 +446,10 @@ Public Class clsAnswersCol
         Catch ex As Exception
             If Reader IsNot Nothing Then Reader.Close()
             Reader = Nothing
-            Command.Dispose()
+            If Command IsNot Nothing Then Command.Dispose()
             Command = Nothing
-            If Connection.State = ConnectionState.Open Then Connection.Close()
-            Connection.Dispose()
+            If Connection IsNot Nothing AndAlso Connection.State = ConnectionState.Open Then Connection.Close()
+            If Connection IsNot Nothing Then Connection.Dispose()
             Connection = Nothing
             Throw New Exception(Me.GetType.ToString & ".LoadBy: " & ex.Message, ex)
         End Try

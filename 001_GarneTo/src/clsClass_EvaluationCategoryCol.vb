@@ -232,7 +232,7 @@ Public Class clsClass_EvaluationCategoryCol
         If _Process Then _where += " AND [Process] = " & wpProcess
         ' BETWEEN includes both ends. Example: WeightDOWN = 10 and WeightUP = 20 match 10, 15 and
         ' 20. If WeightDOWN is greater than WeightUP, no rows match.
-        If _Weight Then _where += " AND [Weight] BETWEEN " & wpWeightDOWN & " AND " & wpWeightUP
+        If _Weight Then _where += " AND [Weight] BETWEEN " & wpWeightDOWN.ToString(System.Globalization.CultureInfo.InvariantCulture) & " AND " & wpWeightUP.ToString(System.Globalization.CultureInfo.InvariantCulture)
         _Sql = String.Format(_Sql, _where)
 
         Dim cnn As New OleDbConnection(clsGeneral.ConnectionString)

@@ -92,8 +92,8 @@ Public Class clsClass_Student
                                     " VALUES      ({0}, {1}, {2}, {3}, ?, {4}) "
 
     ''' <summary>
-    ''' Update fills {1} and {4} from the same id. Because of this, the SET of idEvaluationCategory
-    ''' never changes its stored value.
+    ''' Update fills {1} and {4} from the same id, 0 standing for a stored NULL as in Save. Because of
+    ''' this, the SET of idEvaluationCategory never changes its stored value.
     ''' </summary>
     Private wpUpdateCMD As String = " UPDATE tblClass_Student " & _
                                     " SET    [Weight] = {0} " & _
@@ -101,12 +101,12 @@ Public Class clsClass_Student
                                     " ,      [TAG] = ?  " & _
                                     " WHERE  [idClass] = {2} " & _
                                     " AND    [IdStudent] = {3} " & _
-                                    " AND    [idEvaluationCategory] = {4} " & _
+                                    " AND    IIf(isnull([idEvaluationCategory]), 0, [idEvaluationCategory]) = {4} " & _
                                     " AND    [idClass_EvaluationCategory] = {5} "
     Private wpDeleteCMD As String = " DELETE FROM   tblClass_Student " & _
                                     " WHERE         [idClass] = {0} " & _
                                     " AND           [IdStudent] = {1} " & _
-                                    " AND           [idEvaluationCategory] = {2} " & _
+                                    " AND           IIf(isnull([idEvaluationCategory]), 0, [idEvaluationCategory]) = {2} " & _
                                     " AND           [idClass_EvaluationCategory] = {3} "
     ''' <summary>
     ''' Only Weight is changed. {1} is the filter built by UpdateBy.
@@ -216,7 +216,7 @@ Public Class clsClass_Student
     ''' </summary>
     Public Sub Save()
         Dim _Sql As String = wpInsertCMD
-        _Sql = String.Format(_Sql, wpClass_EvaluationCategory.Id, wpClass.Id, wpStudent.Id, IIf(wpEvaluationCategory.Id = 0, "NULL", wpEvaluationCategory.Id), IIf(wpWeight = 0, "NULL", wpWeight))
+        _Sql = String.Format(System.Globalization.CultureInfo.InvariantCulture, _Sql, wpClass_EvaluationCategory.Id, wpClass.Id, wpStudent.Id, IIf(wpEvaluationCategory.Id = 0, "NULL", wpEvaluationCategory.Id), IIf(wpWeight = 0, "NULL", wpWeight))
         Dim cnn As New OleDbConnection(clsGeneral.ConnectionString)
         Dim cmd As New OleDbCommand(_Sql, cnn)
         ' Fills the single '?' in the VALUES list.
@@ -245,7 +245,7 @@ Public Class clsClass_Student
     ''' </summary>
     Public Sub Update()
         Dim _Sql As String = wpUpdateCMD
-        _Sql = String.Format(_Sql, wpWeight, wpEvaluationCategory.Id, wpClass.Id, wpStudent.Id, wpEvaluationCategory.Id, wpClass_EvaluationCategory.Id)
+        _Sql = String.Format(System.Globalization.CultureInfo.InvariantCulture, _Sql, wpWeight, IIf(wpEvaluationCategory.Id = 0, "NULL", wpEvaluationCategory.Id), wpClass.Id, wpStudent.Id, wpEvaluationCategory.Id, wpClass_EvaluationCategory.Id)
         Dim cnn As New OleDbConnection(clsGeneral.ConnectionString)
         Dim cmd As New OleDbCommand(_Sql, cnn)
         cmd.Parameters.AddWithValue("@TAG", If(wpTAG, ""))
@@ -286,7 +286,7 @@ Public Class clsClass_Student
         ' always equals the number of parameters.
         If _TAG Then _where += " AND TAG = ?"
 
-        _sql = String.Format(_sql, wpWeight, _where)
+        _sql = String.Format(System.Globalization.CultureInfo.InvariantCulture, _sql, wpWeight, _where)
 
 
         Dim cnn As New OleDbConnection(clsGeneral.ConnectionString)

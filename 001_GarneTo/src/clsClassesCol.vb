@@ -757,7 +757,7 @@ Public Class clsClassesCol
         Catch ex As Exception
 
             'Roll back the transaction in case of an error
-            lc_tran.Rollback()
+            If lc_tran IsNot Nothing Then lc_tran.Rollback()
             lc_cmd = Nothing
             'make sure the connection is closed
             If lc_con.State = ConnectionState.Open Then

@@ -412,10 +412,11 @@ Public Class clsColumnOrder
             With oDR
                 While .Read
                     If IsDBNull(oDR("IdClass")) Then
-                        Return False
+                        ExistsRecord = False
                     Else
-                        Return True
+                        ExistsRecord = True
                     End If
+                    Exit While
                 End While
             End With
 

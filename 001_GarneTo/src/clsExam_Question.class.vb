@@ -283,7 +283,7 @@ Public Class clsExam_Question
             ' A Weight or AnswerScore of 0 is written as SQL Null, and Load maps Null back to 0.
             ' Example: Weight 2.5, score 0, exam 12, question 5 gives "[Weight] = 2.5 …
             ' [AnswerScore] = Null … [idExam] = 12 AND [idQuestion] = 5".
-            strUpdateCommand = String.Format(strUpdateCommand, _
+            strUpdateCommand = String.Format(System.Globalization.CultureInfo.InvariantCulture, strUpdateCommand, _
                                    IIf(wpWeight = 0, "Null", wpWeight), _
                                   IIf(wpAnswerScore = 0, "Null", IIf(wpAnswerScore = 1, 1, wpAnswerScore)), _
                                  wpExam.Id, _
@@ -303,7 +303,7 @@ Public Class clsExam_Question
 
         Catch ex As Exception
             'cerrar la conexion
-            objDBCommand.Dispose()
+            If objDBCommand IsNot Nothing Then objDBCommand.Dispose()
             objDBCommand = Nothing
 
             If objDBConnection.State = ConnectionState.Open Then objDBConnection.Close()

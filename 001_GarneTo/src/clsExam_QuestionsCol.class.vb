@@ -434,9 +434,9 @@ Public Class clsExam_QuestionsCol
         Catch ex As Exception
 
             objReader = Nothing
-            objCommand.Dispose()
+            If objCommand IsNot Nothing Then objCommand.Dispose()
             objCommand = Nothing
-            objConn.Dispose()
+            If objConn IsNot Nothing Then objConn.Dispose()
             objConn = Nothing
             objExam_Question = Nothing
             ' The cause is replaced by a fixed message, and no inner exception is attached.

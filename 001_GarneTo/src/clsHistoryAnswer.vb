@@ -245,7 +245,7 @@ Public Class clsHistoryAnswer
             drData = Nothing
             objCmd = Nothing
             ' The connection is closed only if it reached the Open state.
-            If objConn.State = ConnectionState.Open Then
+            If objConn IsNot Nothing AndAlso objConn.State = ConnectionState.Open Then
                 objConn.Close()
                 objConn.Dispose()
             End If
@@ -301,7 +301,7 @@ Public Class clsHistoryAnswer
 
         Catch ex As System.Exception
             objCmd = Nothing
-            If objConn.State = ConnectionState.Open Then
+            If objConn IsNot Nothing AndAlso objConn.State = ConnectionState.Open Then
                 objConn.Close()
                 objConn.Dispose()
             End If
@@ -354,7 +354,7 @@ Public Class clsHistoryAnswer
 
         Catch ex As System.Exception
             objCmd = Nothing
-            If objConn.State = ConnectionState.Open Then
+            If objConn IsNot Nothing AndAlso objConn.State = ConnectionState.Open Then
                 objConn.Close()
                 objConn.Dispose()
             End If
@@ -388,7 +388,7 @@ Public Class clsHistoryAnswer
 
         Catch ex As System.Exception
             objCmd = Nothing
-            If objConn.State = ConnectionState.Open Then
+            If objConn IsNot Nothing AndAlso objConn.State = ConnectionState.Open Then
                 objConn.Close()
                 objConn.Dispose()
             End If

@@ -215,7 +215,7 @@ Public Class clsHistoryAnswersCol
             cmdGeneral = Nothing
             ' The connection is closed in this branch only if Open succeeded, so a failure
             ' while opening skips the close.
-            If cnnGeneral.State = ConnectionState.Open Then
+            If cnnGeneral IsNot Nothing AndAlso cnnGeneral.State = ConnectionState.Open Then
                 cnnGeneral.Close()
                 cnnGeneral.Dispose()
             End If
@@ -307,7 +307,7 @@ Public Class clsHistoryAnswersCol
         Catch ex As Exception
             rdrGeneral = Nothing
             cmdGeneral = Nothing
-            If cnnGeneral.State = ConnectionState.Open Then
+            If cnnGeneral IsNot Nothing AndAlso cnnGeneral.State = ConnectionState.Open Then
                 cnnGeneral.Close()
                 cnnGeneral.Dispose()
             End If

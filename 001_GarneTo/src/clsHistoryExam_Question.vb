@@ -184,7 +184,7 @@ Public Class clsHistoryExam_Question
             oleDbComm = Nothing
             ' The connection is closed only if it reached the open state. The original error is
             ' kept as the inner exception.
-            If oleDbConn.State = ConnectionState.Open Then
+            If oleDbConn IsNot Nothing AndAlso oleDbConn.State = ConnectionState.Open Then
                 oleDbConn.Close()
                 oleDbConn.Dispose()
             End If
@@ -206,7 +206,7 @@ Public Class clsHistoryExam_Question
             ' Comparing a number with Nothing tests it against zero, so any zero field is written
             ' as Null. For example, AnswerScore 0 is stored as Null, and Load reads that back as
             ' 0. Save always inserts, so use UpDate for a row that already exists.
-            oleDbComm = New OleDbCommand(String.Format(Me.wpSqlAccessInsert, _
+            oleDbComm = New OleDbCommand(String.Format(System.Globalization.CultureInfo.InvariantCulture, Me.wpSqlAccessInsert, _
                                                            IIf(Me.wpidExam = Nothing, "Null", Me.wpidExam), _
                                                            IIf(Me.wpidQuestion = Nothing, "Null", Me.wpidQuestion), _
                                                            IIf(Me.wpWeight = Nothing, "Null", Me.wpWeight), _
@@ -226,7 +226,7 @@ Public Class clsHistoryExam_Question
             oleDbConn = Nothing
         Catch ex As Exception
             oleDbComm = Nothing
-            If oleDbConn.State = ConnectionState.Open Then
+            If oleDbConn IsNot Nothing AndAlso oleDbConn.State = ConnectionState.Open Then
                 oleDbConn.Close()
                 oleDbConn.Dispose()
             End If
@@ -243,7 +243,7 @@ Public Class clsHistoryExam_Question
             oleDbConn = New OleDbConnection(clsGeneral.ConnectionString)
             oleDbConn.Open()
 
-            oleDbComm = New OleDbCommand(String.Format(Me.wpSqlAccessUpdate, _
+            oleDbComm = New OleDbCommand(String.Format(System.Globalization.CultureInfo.InvariantCulture, Me.wpSqlAccessUpdate, _
                                                            IIf(Me.wpWeight = Nothing, "Null", Me.wpWeight), _
                                                            IIf(Me.wpStudentAnswer = "", "Null", "?" _
                                                            ), IIf(Me.wpAnswerScore = Nothing, "Null", Me.wpAnswerScore), _
@@ -260,7 +260,7 @@ Public Class clsHistoryExam_Question
             oleDbConn = Nothing
         Catch ex As Exception
             oleDbComm = Nothing
-            If oleDbConn.State = ConnectionState.Open Then
+            If oleDbConn IsNot Nothing AndAlso oleDbConn.State = ConnectionState.Open Then
                 oleDbConn.Close()
                 oleDbConn.Dispose()
             End If
@@ -288,7 +288,7 @@ Public Class clsHistoryExam_Question
             oleDbConn = Nothing
         Catch ex As Exception
             oleDbComm = Nothing
-            If oleDbConn.State = ConnectionState.Open Then
+            If oleDbConn IsNot Nothing AndAlso oleDbConn.State = ConnectionState.Open Then
                 oleDbConn.Close()
                 oleDbConn.Dispose()
             End If

@@ -159,7 +159,7 @@ Public Class clsHistoryExam_QuestionsCol
         Catch ex As Exception
             oleDbReader = Nothing
             oleDbComm = Nothing
-            If oleDbConn.State = ConnectionState.Open Then
+            If oleDbConn IsNot Nothing AndAlso oleDbConn.State = ConnectionState.Open Then
                 oleDbConn.Close()
                 oleDbConn.Dispose()
             End If
@@ -187,11 +187,11 @@ Public Class clsHistoryExam_QuestionsCol
             oleDbConn.Open()
             If idExam Then strWhereClause = strWhereClause & " AND [idExam] = " & wpidExam
             If idQuestion Then strWhereClause = strWhereClause & " AND [idQuestion] = " & wpidQuestion
-            If Weight Then strWhereClause = strWhereClause & " AND [Weight] = " & wpWeight
+            If Weight Then strWhereClause = strWhereClause & " AND [Weight] = " & wpWeight.ToString(System.Globalization.CultureInfo.InvariantCulture)
             ' This is the only "?" in the query, so the single parameter added below always binds
             ' to it.
             If StudentAnswer Then strWhereClause = strWhereClause & " AND [StudentsAnswer] LIKE ?"
-            If AnswerScore Then strWhereClause = strWhereClause & " AND [AnswerScore] = " & wpAnswerScore
+            If AnswerScore Then strWhereClause = strWhereClause & " AND [AnswerScore] = " & wpAnswerScore.ToString(System.Globalization.CultureInfo.InvariantCulture)
             If QuestionOrderNumber Then strWhereClause = strWhereClause & " AND [QuestionOrderNumber] = " & wpQuestionOrderNumber
 
 
@@ -226,7 +226,7 @@ Public Class clsHistoryExam_QuestionsCol
         Catch ex As Exception
             oleDbReader = Nothing
             oleDbComm = Nothing
-            If oleDbConn.State = ConnectionState.Open Then
+            If oleDbConn IsNot Nothing AndAlso oleDbConn.State = ConnectionState.Open Then
                 oleDbConn.Close()
                 oleDbConn.Dispose()
             End If

@@ -349,7 +349,7 @@ Public Class clsHistoryExamsCol
             SqlAccessCommand = Nothing
             ' Only an open connection is closed here, since a failure may occur before Open
             ' succeeds.
-            If myConnection.State = ConnectionState.Open Then
+            If myConnection IsNot Nothing AndAlso myConnection.State = ConnectionState.Open Then
                 myConnection.Close()
                 myConnection.Dispose()
             End If
@@ -457,11 +457,11 @@ Public Class clsHistoryExamsCol
             End If
 
             If _Result Then
-                Sql += " AND [Dummy03] = " + CType(Me.wpResult, String)
+                Sql += " AND [Dummy03] = " + Me.wpResult.ToString(System.Globalization.CultureInfo.InvariantCulture)
             End If
 
             If _BetweenResults Then
-                Sql += " AND [Dummy03] BETWEEN " + CType(Me.wpValueResult1, String) + " AND " + CType(Me.wpValueResult2, String)
+                Sql += " AND [Dummy03] BETWEEN " + Me.wpValueResult1.ToString(System.Globalization.CultureInfo.InvariantCulture) + " AND " + Me.wpValueResult2.ToString(System.Globalization.CultureInfo.InvariantCulture)
             End If
 
             SqlAccessCommand = New System.Data.OleDb.OleDbCommand(Me.wpSqlAccessSelectAll + Sql, myConnection)
@@ -560,7 +560,7 @@ Public Class clsHistoryExamsCol
         Catch ex As Exception
             myReader = Nothing
             SqlAccessCommand = Nothing
-            If myConnection.State = ConnectionState.Open Then
+            If myConnection IsNot Nothing AndAlso myConnection.State = ConnectionState.Open Then
                 myConnection.Close()
                 myConnection.Dispose()
             End If

@@ -3,13 +3,16 @@ Imports System.Data.OleDb
 
 ''' <summary>
 ''' One row of tblHistoryReading_Question, identified by its three ids together. Every statement
-''' here puts the current field values into the SQL text with String.Format. Because the fields are
-''' UInteger, they format as plain digits.
+''' here puts the current field values, and UpDate the key last loaded or saved, into the SQL text
+''' with String.Format. Because the fields are UInteger, they format as plain digits.
 ''' </summary>
 Public Class clsHistoryReading_Question
     Private wpidExam As UInteger
     Private wpidReading As UInteger
     Private wpidQuestion As UInteger
+    ' The key as last loaded or saved. UpDate finds the row by it, so it can move the row to the
+    ' current ids.
+    Private wpKeyidExam, wpKeyidReading, wpKeyidQuestion As UInteger
 
     ''' <summary>
     ''' Placeholders {0} to {2} take idExam, idReading and idQuestion in that order. The insert and
@@ -105,6 +108,7 @@ Public Class clsHistoryReading_Question
                     wpidExam = CUInt(IIf(IsDBNull(drdDB("idExam")), 0, drdDB("idExam")))
                     wpidReading = CUInt(IIf(IsDBNull(drdDB("idReading")), 0, drdDB("idReading")))
                     wpidQuestion = CUInt(IIf(IsDBNull(drdDB("idQuestion")), 0, drdDB("idQuestion")))
+                    wpKeyidExam = wpidExam : wpKeyidReading = wpidReading : wpKeyidQuestion = wpidQuestion
                 End If
             End While
             drdDB.Close()
@@ -117,7 +121,7 @@ Public Class clsHistoryReading_Question
         Catch ex As Exception
             drdDB = Nothing
             cmdDB = Nothing
-            If cnnDB.State = ConnectionState.Open Then
+            If cnnDB IsNot Nothing AndAlso cnnDB.State = ConnectionState.Open Then
                 cnnDB.Dispose()
                 cnnDB.Close()
             End If
@@ -143,6 +147,7 @@ Public Class clsHistoryReading_Question
                                                     wpidReading, _
                                                     wpidQuestion), cnnDB)
             cmdDB.ExecuteNonQuery()
+            wpKeyidExam = wpidExam : wpKeyidReading = wpidReading : wpKeyidQuestion = wpidQuestion
             cmdDB.Dispose()
             cmdDB = Nothing
             cnnDB.Close()
@@ -150,7 +155,7 @@ Public Class clsHistoryReading_Question
             cnnDB = Nothing
         Catch ex As Exception
             cmdDB = Nothing
-            If cnnDB.State = ConnectionState.Open Then
+            If cnnDB IsNot Nothing AndAlso cnnDB.State = ConnectionState.Open Then
                 cnnDB.Dispose()
                 cnnDB.Close()
             End If
@@ -169,10 +174,11 @@ Public Class clsHistoryReading_Question
                                                     wpidExam, _
                                                     wpidReading, _
                                                     wpidQuestion, _
-                                                    wpidExam, _
-                                                    wpidReading, _
-                                                    wpidQuestion), cnnDB)
+                                                    wpKeyidExam, _
+                                                    wpKeyidReading, _
+                                                    wpKeyidQuestion), cnnDB)
             cmdDB.ExecuteNonQuery()
+            wpKeyidExam = wpidExam : wpKeyidReading = wpidReading : wpKeyidQuestion = wpidQuestion
             cmdDB.Dispose()
             cmdDB = Nothing
             cnnDB.Close()
@@ -180,7 +186,7 @@ Public Class clsHistoryReading_Question
             cnnDB = Nothing
         Catch ex As Exception
             cmdDB = Nothing
-            If cnnDB.State = ConnectionState.Open Then
+            If cnnDB IsNot Nothing AndAlso cnnDB.State = ConnectionState.Open Then
                 cnnDB.Dispose()
                 cnnDB.Close()
             End If
@@ -211,7 +217,7 @@ Public Class clsHistoryReading_Question
             cnnDB = Nothing
         Catch ex As Exception
             cmdDB = Nothing
-            If cnnDB.State = ConnectionState.Open Then
+            If cnnDB IsNot Nothing AndAlso cnnDB.State = ConnectionState.Open Then
                 cnnDB.Dispose()
                 cnnDB.Close()
             End If

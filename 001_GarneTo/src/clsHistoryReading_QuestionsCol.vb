@@ -134,7 +134,7 @@ Public Class clsHistoryReading_QuestionsCol
     Catch ex As Exception
       drdDB = Nothing
       cmdDB = Nothing
-      If cnnDB.State = ConnectionState.Open Then
+      If cnnDB IsNot Nothing AndAlso cnnDB.State = ConnectionState.Open Then
         cnnDB.Dispose()
         cnnDB.Close()
       End If
@@ -192,7 +192,7 @@ Public Class clsHistoryReading_QuestionsCol
     Catch ex As Exception
       drdDB = Nothing
       cmdDB = Nothing
-      If cnnDB.State = ConnectionState.Open Then
+      If cnnDB IsNot Nothing AndAlso cnnDB.State = ConnectionState.Open Then
         cnnDB.Dispose()
         cnnDB.Close()
       End If

@@ -417,10 +417,10 @@ Public Class clsInstructor
 
         Catch ex As Exception
             'RollBack this entire transaction if there's an error
-            sqlTransaction.Rollback()
+            If sqlTransaction IsNot Nothing Then sqlTransaction.Rollback()
 
             'clean up
-            qryCommand.Dispose()
+            If qryCommand IsNot Nothing Then qryCommand.Dispose()
             If sqlConnection.State = ConnectionState.Open Then
                 sqlConnection.Close()
             End If
@@ -488,10 +488,10 @@ Public Class clsInstructor
 
         Catch ex As Exception
             'RollBack this entire transaction if there's an error
-            sqlTransaction.Rollback()
+            If sqlTransaction IsNot Nothing Then sqlTransaction.Rollback()
 
             'clean up
-            qryCommand.Dispose()
+            If qryCommand IsNot Nothing Then qryCommand.Dispose()
             If sqlConnection.State = ConnectionState.Open Then
                 sqlConnection.Close()
             End If
@@ -560,7 +560,7 @@ Public Class clsInstructor
 
         Catch ex As Exception
             'RollBack this entire transaction if there's an error
-            sqlTransaction.Rollback()
+            If sqlTransaction IsNot Nothing Then sqlTransaction.Rollback()
 
             'clean up
             qryCommand.Dispose()

@@ -282,7 +282,7 @@ Public Class clsOwners
 
         Catch ex As Exception
 
-            wlTran.Rollback()
+            If wlTran IsNot Nothing Then wlTran.Rollback()
             wlTranCMD.Dispose()
 
             If wlConnection.State() = ConnectionState.Open Then

@@ -128,11 +128,11 @@ Public Class clsQuestionOrderForExam
         Dim i As Integer = 0
         Dim wpValidate As Boolean = True
         Try
+            Randomize()
             For i = 1 To 14
                 Dim positionCero As Integer = 0
                 Dim intControlRandom As Integer = 0
                 Do
-                    Randomize()
                     ' Rnd() is in [0,1), so this spans 0.4 to just under 14.4 and rounds to 0 to
                     ' 14; for example, 0.5 gives 7.4, which becomes 7.
                     sectionRandom = (Rnd() + 0.1) * 14 - 1
@@ -177,7 +177,7 @@ Public Class clsQuestionOrderForExam
         Dim aryLimit As Integer = 12
         For aryIndex = 0 To aryLimit - 1
             ' Each string is converted to Integer; at least 12 numeric entries are required, and
-            ' slots 13 and 14 keep their earlier values.
+            ' slots 13 and 14 stay 0, as cleanArrays left them.
             aryRandomOrder(aryIndex + 1) = wpSectionOrder(aryIndex)
         Next
     End Sub
@@ -192,6 +192,7 @@ Public Class clsQuestionOrderForExam
                 arySeccion(i, j) = -1
             Next
         Next
+        ReDim aryRandomOrder(limit2)
     End Sub
     'Preparar el Orden Final de las Preguntas
     Private Sub fillOrderCol()

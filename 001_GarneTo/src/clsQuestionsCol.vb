@@ -566,7 +566,7 @@ Public Class clsQuestionsCol
             dbcon.Dispose()
             dbcon = Nothing
 
-            Throw New Exception("Error while loading questions for written exam")
+            Throw New Exception("Error while loading questions for written exam", e)
 
         End Try
 
@@ -778,6 +778,8 @@ Public Class clsQuestionsCol
     ''' mapped to QuestionMediaFileName.
     ''' </summary>
     Public Sub LoadByidQuestionList(ByVal prmidsQuestions As ArrayList)
+        ' An empty list loads nothing, since an empty In list is not valid SQL.
+        If prmidsQuestions.Count = 0 Then Exit Sub
         Dim dbCon As OleDb.OleDbConnection = Nothing
         Dim dbCmd As OleDb.OleDbCommand = Nothing
         Dim dbReader As OleDb.OleDbDataReader = Nothing
@@ -850,13 +852,13 @@ Public Class clsQuestionsCol
 
         Catch ex As Exception
 
-            dbReader.Close()
+            If dbReader IsNot Nothing Then dbReader.Close()
             dbReader = Nothing
-            dbCmd.Dispose()
+            If dbCmd IsNot Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
 
 
-            If dbCon.State = ConnectionState.Open Then
+            If dbCon IsNot Nothing AndAlso dbCon.State = ConnectionState.Open Then
                 dbCon.Close()
             End If
             dbCon = Nothing
@@ -938,16 +940,16 @@ Public Class clsQuestionsCol
 
         Catch ex As Exception
 
-            dbReader.Close()
+            If dbReader IsNot Nothing Then dbReader.Close()
 
             dbReader = Nothing
-            dbCmd.Dispose()
+            If dbCmd IsNot Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
-            If dbCon.State = ConnectionState.Open Then
+            If dbCon IsNot Nothing AndAlso dbCon.State = ConnectionState.Open Then
                 dbCon.Close()
 
             End If
-            dbCon.Dispose()
+            If dbCon IsNot Nothing Then dbCon.Dispose()
             dbCon = Nothing
             Throw New Exception(Me.GetType.ToString & ".LoadBy: " & ex.Message, ex)
 
@@ -1019,16 +1021,16 @@ Public Class clsQuestionsCol
             dbCon = Nothing
 
         Catch ex As Exception
-            dbReader.Close()
+            If dbReader IsNot Nothing Then dbReader.Close()
 
             dbReader = Nothing
-            dbCmd.Dispose()
+            If dbCmd IsNot Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
-            If dbCon.State = ConnectionState.Open Then
+            If dbCon IsNot Nothing AndAlso dbCon.State = ConnectionState.Open Then
                 dbCon.Close()
 
             End If
-            dbCon.Dispose()
+            If dbCon IsNot Nothing Then dbCon.Dispose()
             dbCon = Nothing
             Throw New Exception(Me.GetType.ToString & ".LoadBy: " & ex.Message, ex)
 
@@ -1098,16 +1100,16 @@ Public Class clsQuestionsCol
             dbCon = Nothing
 
         Catch ex As Exception
-            dbReader.Close()
+            If dbReader IsNot Nothing Then dbReader.Close()
 
             dbReader = Nothing
-            dbCmd.Dispose()
+            If dbCmd IsNot Nothing Then dbCmd.Dispose()
             dbCmd = Nothing
-            If dbCon.State = ConnectionState.Open Then
+            If dbCon IsNot Nothing AndAlso dbCon.State = ConnectionState.Open Then
                 dbCon.Close()
 
             End If
-            dbCon.Dispose()
+            If dbCon IsNot Nothing Then dbCon.Dispose()
             dbCon = Nothing
             Throw New Exception(Me.GetType.ToString & ".LoadBy: " & ex.Message, ex)
 

@@ -207,10 +207,10 @@ Public Class clsReading
         Catch ex As Exception
             If lcReader IsNot Nothing Then lcReader.Close()
             lcReader = Nothing
-            lcCommand.Dispose()
+            If lcCommand IsNot Nothing Then lcCommand.Dispose()
             lcCommand = Nothing
 
-            If lcConnection.State = ConnectionState.Open Then lcConnection.Close()
+            If lcConnection IsNot Nothing AndAlso lcConnection.State = ConnectionState.Open Then lcConnection.Close()
             lcConnection = Nothing
 
             Throw New Exception(Me.GetType.ToString & ".LoadBy: " & ex.Message, ex)

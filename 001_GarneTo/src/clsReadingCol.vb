@@ -348,6 +348,8 @@ Public Class clsReadingCol
     ' Fecha: 03/10/2007
     '---------------------------------------------
     Public Sub LoadByidQuestionList(ByVal prmidsQuestions As ArrayList)
+        ' An empty list loads nothing, since an empty In list is not valid SQL.
+        If prmidsQuestions.Count = 0 Then Exit Sub
         Dim str As String
         Dim wklDbConnection As OleDb.OleDbConnection = Nothing
         Dim wklDbCommand As OleDb.OleDbCommand = Nothing
@@ -369,9 +371,7 @@ Public Class clsReadingCol
             Next
             ' Trim drops the trailing space and Remove drops the last character, which is the
             ' final comma. For ids 3 and 7, " Q.[idQuestion] In (3, 7, " becomes "Q.[idQuestion]
-            ' In (3, 7". With an empty list there is no comma, so the removed character is the
-            ' opening parenthesis. The statement then ends in "In )", the database rejects it, and
-            ' the error comes back wrapped.
+            ' In (3, 7".
             CadenaLike = Microsoft.VisualBasic.Trim(CadenaLike).Remove(Microsoft.VisualBasic.Len(Microsoft.VisualBasic.Trim(CadenaLike)) - 1)
             CadenaLike = CadenaLike & ")"
             str = wpSelectByQuestionList

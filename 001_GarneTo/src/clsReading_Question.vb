@@ -8,6 +8,9 @@ Public Class clsReading_Question
     ' Private members 
     Private wpReading As clsReading
     Private wpQuestion As clsQuestion
+    ' The pair as last loaded or saved. Update finds the row by it, so it can move the link to the
+    ' current ids.
+    Private wpidReadingKey, wpidQuestionKey As UInteger
     Private wpSelectCommand As String
     Private wpInsertCommand As String
     Private wpUpdateCommand As String
@@ -117,6 +120,7 @@ Public Class clsReading_Question
                                        0, .Item("idReading"))
                     wpQuestion.Id = IIf(IsDBNull(.Item("idQuestion")), _
                                        0, .Item("idQuestion"))
+                    wpidReadingKey = wpReading.Id : wpidQuestionKey = wpQuestion.Id
                 Loop
             End With
 
@@ -131,7 +135,7 @@ Public Class clsReading_Question
         Catch ex As Exception
             lcReader = Nothing
             lcCommand = Nothing
-            If lcConnection.State = ConnectionState.Open Then lcConnection.Close()
+            If lcConnection IsNot Nothing AndAlso lcConnection.State = ConnectionState.Open Then lcConnection.Close()
             lcConnection = Nothing
             Throw New Exception(Me.GetType.ToString & ".Load: " & ex.Message, ex)
         End Try
@@ -167,6 +171,7 @@ Public Class clsReading_Question
 
             ' Execute query. 
             lcCommand.ExecuteNonQuery()
+            wpidReadingKey = wpReading.Id : wpidQuestionKey = wpQuestion.Id
 
             lcCommand.Dispose()
             lcCommand = Nothing
@@ -176,7 +181,7 @@ Public Class clsReading_Question
 
         Catch ex As Exception
             lcCommand = Nothing
-            If lcConnection.State = ConnectionState.Open Then lcConnection.Close()
+            If lcConnection IsNot Nothing AndAlso lcConnection.State = ConnectionState.Open Then lcConnection.Close()
             lcConnection = Nothing
             Throw New Exception(Me.GetType.ToString & ".Save: " & ex.Message, ex)
         End Try
@@ -193,7 +198,7 @@ Public Class clsReading_Question
 
             ' Build primary key filter 
             lcFilter = lcFilter & _
-                       " AND idReading = " & CStr(wpReading.Id) & " AND idQuestion = " & CStr(wpQuestion.Id)
+                       " AND idReading = " & CStr(wpidReadingKey) & " AND idQuestion = " & CStr(wpidQuestionKey)
 
             ' Prepare the query 
             lcQuery = wpUpdateCommand
@@ -217,6 +222,7 @@ Public Class clsReading_Question
 
             ' Execute query. 
             lcCommand.ExecuteNonQuery()
+            wpidReadingKey = wpReading.Id : wpidQuestionKey = wpQuestion.Id
 
             lcCommand.Dispose()
             lcCommand = Nothing
@@ -226,7 +232,7 @@ Public Class clsReading_Question
 
         Catch ex As Exception
             lcCommand = Nothing
-            If lcConnection.State = ConnectionState.Open Then lcConnection.Close()
+            If lcConnection IsNot Nothing AndAlso lcConnection.State = ConnectionState.Open Then lcConnection.Close()
             lcConnection = Nothing
             Throw New Exception(Me.GetType.ToString & ".Update: " & ex.Message, ex)
         End Try
@@ -273,7 +279,7 @@ Public Class clsReading_Question
 
         Catch ex As Exception
             lcCommand = Nothing
-            If lcConnection.State = ConnectionState.Open Then lcConnection.Close()
+            If lcConnection IsNot Nothing AndAlso lcConnection.State = ConnectionState.Open Then lcConnection.Close()
             lcConnection = Nothing
             Throw New Exception(Me.GetType.ToString & ".Delete: " & ex.Message, ex)
         End Try
@@ -327,8 +333,8 @@ Public Class clsReading_Question
             If lcCommand IsNot Nothing Then lcCommand.Dispose()
             lcCommand = Nothing
 
-            If lcConnection.State = ConnectionState.Open Then lcConnection.Close()
-            lcConnection.Dispose()
+            If lcConnection IsNot Nothing AndAlso lcConnection.State = ConnectionState.Open Then lcConnection.Close()
+            If lcConnection IsNot Nothing Then lcConnection.Dispose()
             lcConnection = Nothing
 
             Throw New Exception("Error borrando registro: " & ex.Message)

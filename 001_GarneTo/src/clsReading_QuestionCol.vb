@@ -182,7 +182,7 @@ Public Class clsReading_QuestionCol
             lcReader = Nothing
             lcCommand = Nothing
 
-            If lcConnection.State = ConnectionState.Open Then
+            If lcConnection IsNot Nothing AndAlso lcConnection.State = ConnectionState.Open Then
                 lcConnection.Close()
             End If
             lcConnection = Nothing
@@ -259,7 +259,7 @@ Public Class clsReading_QuestionCol
             lcReader = Nothing
             lcCommand = Nothing
 
-            If lcConnection.State = ConnectionState.Open Then
+            If lcConnection IsNot Nothing AndAlso lcConnection.State = ConnectionState.Open Then
                 lcConnection.Close()
             End If
             lcConnection = Nothing
@@ -269,16 +269,18 @@ Public Class clsReading_QuestionCol
     End Sub
 
     ''' <summary>
-    ''' Builds an In list from the items. For example, "3" and "7" give " RQ.[idReading] In (3, 7)".
+    ''' Builds an In list from the items. For example, "3" and "7" give " RQ.[idQuestion] In (3, 7)".
     ''' Each item goes through CLng, so a non-numeric item throws, and only numbers reach the SQL.
     ''' </summary>
     Public Sub LoadByidQuestionList(prmidsQuestions As ArrayList)
+        ' An empty list loads nothing, since an empty In list is not valid SQL.
+        If prmidsQuestions.Count = 0 Then Exit Sub
         Dim lcQuery As String
         Dim lcCommand As OleDbCommand = Nothing
         Dim lcConnection As OleDbConnection = Nothing
         Dim lcReader As OleDbDataReader = Nothing
         Dim lcItem As clsReading_Question = Nothing
-        Dim lcFilter As String = " RQ.[idReading] In ("
+        Dim lcFilter As String = " RQ.[idQuestion] In ("
         Dim lcid As String
 
         lcQuery = ""
@@ -290,8 +292,7 @@ Public Class clsReading_QuestionCol
             Next
 
             ' After the loop the text ends in ", ". Trim drops the space and Remove drops the last
-            ' comma. With an empty list the last character is "(", so the query is malformed and
-            ' the database call throws.
+            ' comma.
             lcFilter = Trim(lcFilter).Remove(Len(Trim(lcFilter)) - 1)
             lcFilter = lcFilter & ")"
 

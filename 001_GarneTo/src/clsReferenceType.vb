@@ -244,12 +244,12 @@ Public Class clsReferenceType
 
         Catch oExcept As Exception
 
-            objDr.Close()
+            If objDr IsNot Nothing Then objDr.Close()
             objDr = Nothing
-            objcmd.Dispose()
+            If objcmd IsNot Nothing Then objcmd.Dispose()
             objcmd = Nothing
 
-            If objConn.State = ConnectionState.Open Then
+            If objConn IsNot Nothing AndAlso objConn.State = ConnectionState.Open Then
                 objConn.Close()
             End If
 
@@ -319,7 +319,7 @@ Public Class clsReferenceType
 
         Catch oExcept As Exception
 
-            objDr.Close()
+            If objDr IsNot Nothing Then objDr.Close()
             objDr = Nothing
             dbcommand.Dispose()
             dbcommand = Nothing
@@ -426,15 +426,15 @@ Public Class clsReferenceType
 
         Catch oExcept As Exception
 
-            dbtransaction.Rollback()
+            If dbtransaction IsNot Nothing Then dbtransaction.Rollback()
 
-            dbcommand.Dispose()
+            If dbcommand IsNot Nothing Then dbcommand.Dispose()
 
-            If dbconnection.State = ConnectionState.Open Then
+            If dbconnection IsNot Nothing AndAlso dbconnection.State = ConnectionState.Open Then
                 dbconnection.Close()
             End If
 
-            dbconnection.Dispose()
+            If dbconnection IsNot Nothing Then dbconnection.Dispose()
             dbconnection = Nothing
 
             Throw New Exception(Me.GetType().ToString() & _

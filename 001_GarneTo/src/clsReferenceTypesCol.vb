@@ -194,6 +194,8 @@ Public Class clsReferenceTypesCol
     ''' because the loop variable is typed As String.
     ''' </summary>
     Public Sub LoadByidQuestionList(ByVal prmidsQuestion As ArrayList)
+        ' An empty list loads nothing, since an empty In list is not valid SQL.
+        If prmidsQuestion.Count = 0 Then Exit Sub
 
         Dim strQuery As String = ""
 
@@ -266,15 +268,15 @@ Public Class clsReferenceTypesCol
 
         Catch oExcept As Exception
 
-            dbdatareader.Close()
+            If dbdatareader IsNot Nothing Then dbdatareader.Close()
 
             dbdatareader = Nothing
 
-            dbcommand.Dispose()
+            If dbcommand IsNot Nothing Then dbcommand.Dispose()
 
             dbcommand = Nothing
 
-            If dbconnection.State = ConnectionState.Open Then
+            If dbconnection IsNot Nothing AndAlso dbconnection.State = ConnectionState.Open Then
                 dbconnection.Close()
             End If
 
@@ -347,12 +349,12 @@ Public Class clsReferenceTypesCol
 
         Catch oExcept As Exception
 
-            objDr.Close()
+            If objDr IsNot Nothing Then objDr.Close()
             objDr = Nothing
-            objcmd.Dispose()
+            If objcmd IsNot Nothing Then objcmd.Dispose()
             objcmd = Nothing
 
-            If objConn.State = ConnectionState.Open Then
+            If objConn IsNot Nothing AndAlso objConn.State = ConnectionState.Open Then
                 objConn.Close()
             End If
 

@@ -547,7 +547,7 @@ Public Class clsReferencesCol
             ' Destroy
             wloCommand = Nothing
 
-            If wloConnection.State = ConnectionState.Open Then wloConnection.Close()
+            If wloConnection IsNot Nothing AndAlso wloConnection.State = ConnectionState.Open Then wloConnection.Close()
             wloConnection = Nothing
 
             ' The message is prefixed with the method name, and ex is kept as InnerException for
@@ -560,6 +560,8 @@ Public Class clsReferencesCol
     ' Load the references of a list of questions
     ' @param prmidsQuestions list of question ids
     Public Sub LoadByidQuestionList(ByVal prmidsQuestions As ArrayList)
+        ' An empty list loads nothing, since an empty In list is not valid SQL.
+        If prmidsQuestions.Count = 0 Then Exit Sub
 
         Dim wloConnection As OleDbConnection = Nothing
         Dim wloCommand As OleDbCommand = Nothing
@@ -637,10 +639,10 @@ Public Class clsReferencesCol
             loResult = Nothing
 
             ' Destroy
-            wloCommand.Dispose()
+            If wloCommand IsNot Nothing Then wloCommand.Dispose()
             wloCommand = Nothing
 
-            If wloConnection.State = ConnectionState.Open Then wloConnection.Close()
+            If wloConnection IsNot Nothing AndAlso wloConnection.State = ConnectionState.Open Then wloConnection.Close()
             wloConnection = Nothing
 
             ' The runtime type name is used as the prefix, so a derived class reports its own
@@ -708,10 +710,10 @@ Public Class clsReferencesCol
             ' wodbDataReader is Nothing if ExecuteReader was never reached.
             If wodbDataReader IsNot Nothing Then wodbDataReader.Close()
             wodbDataReader = Nothing
-            wodbCommand.Dispose()
+            If wodbCommand IsNot Nothing Then wodbCommand.Dispose()
             wodbCommand = Nothing
-            If wodbConnection.State = ConnectionState.Open Then wodbConnection.Close()
-            wodbConnection.Dispose()
+            If wodbConnection IsNot Nothing AndAlso wodbConnection.State = ConnectionState.Open Then wodbConnection.Close()
+            If wodbConnection IsNot Nothing Then wodbConnection.Dispose()
             wodbConnection = Nothing
 
             Throw New Exception(Me.GetType.ToString & ".LoadBy: " & ex.Message, ex)
@@ -775,10 +777,10 @@ Public Class clsReferencesCol
         Catch ex As Exception
             If wodbDataReader IsNot Nothing Then wodbDataReader.Close()
             wodbDataReader = Nothing
-            wodbCommand.Dispose()
+            If wodbCommand IsNot Nothing Then wodbCommand.Dispose()
             wodbCommand = Nothing
-            If wodbConnection.State = ConnectionState.Open Then wodbConnection.Close()
-            wodbConnection.Dispose()
+            If wodbConnection IsNot Nothing AndAlso wodbConnection.State = ConnectionState.Open Then wodbConnection.Close()
+            If wodbConnection IsNot Nothing Then wodbConnection.Dispose()
             wodbConnection = Nothing
 
             Throw New Exception(Me.GetType.ToString & ".LoadBy: " & ex.Message, ex)

@@ -446,7 +446,7 @@ Public Class clsSchool
 
         Catch ex As Exception
             ' Dispose objects
-            oTransaction.Rollback()
+            If oTransaction IsNot Nothing Then oTransaction.Rollback()
             oCommand.Dispose()
             ' Close connection
             If oConnection.State = ConnectionState.Open Then

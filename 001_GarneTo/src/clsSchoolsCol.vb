@@ -516,7 +516,7 @@ Public Class clsSchoolsCol
         Catch ex As Exception
             myReader = Nothing
             LoadCmd = Nothing
-            If LoadCn.State = ConnectionState.Open Then LoadCn.Close()
+            If LoadCn IsNot Nothing AndAlso LoadCn.State = ConnectionState.Open Then LoadCn.Close()
             LoadCn = Nothing
             Throw New Exception("clsSchoolsCol.LoadSchoolsinClasses: " & ex.Message.ToString, ex)
 

@@ -21,7 +21,7 @@ Public Class clsStatusBar
     Private wpIdReference As UInt32
 
     ''' <summary>
-    ''' Each total is overwritten on every load, unlike the level counters below.
+    ''' Each total is overwritten on every load, as are the level counters below.
     ''' </summary>
     Private wpSubjectTotalQuestions As Long
     Private wpThemeTotalQuestions As Long
@@ -29,9 +29,8 @@ Public Class clsStatusBar
     Private wpReferenceTotalQuestion As Long
 
     ''' <summary>
-    ''' Level counters only ever grow. LevelSelection adds to them and only Dispose sets them back
-    ''' to zero, so loading the same scope twice doubles these counts while the total stays the
-    ''' same.
+    ''' Level counters. LevelSelection sets the scope's four back to zero and counts them afresh, so
+    ''' loading the same scope twice gives the same counts.
     ''' </summary>
     Private wpBasicQuestions_Subject As Long = 0
     Private wpIntermediateQuestions_Subject As Long = 0
@@ -404,6 +403,16 @@ Public Class clsStatusBar
     ''' wpLoadSeccion. 1 is basic, 2 intermediate, 3 advanced and 4 complex.
     ''' </summary>
     Private Sub LevelSelection(ByVal wpQuestions As clsQuestionsCol, ByVal wpLoadSeccion As String)
+        Select Case wpLoadSeccion
+            Case "Subject"
+                wpBasicQuestions_Subject = 0 : wpIntermediateQuestions_Subject = 0 : wpAdvancedQuestions_Subject = 0 : wpComplexQuestions_Subject = 0
+            Case "Theme"
+                wpBasicQuestions_Theme = 0 : wpIntermediateQuestions_Theme = 0 : wpAdvancedQuestions_Theme = 0 : wpComplexQuestions_Theme = 0
+            Case "Subtheme"
+                wpBasicQuestions_Subtheme = 0 : wpIntermediateQuestions_Subtheme = 0 : wpAdvancedQuestions_Subtheme = 0 : wpComplexQuestions_Subtheme = 0
+            Case "Reference"
+                wpBasicQuestions_Reference = 0 : wpIntermediateQuestions_Reference = 0 : wpAdvancedQuestions_Reference = 0 : wpComplexQuestions_Reference = 0
+        End Select
         For Each wlQuestion As clsQuestion In wpQuestions
             ' wpLoadSeccion must be exactly "Subject", "Theme", "Subtheme" or "Reference". Any
             ' other value matches no case, and nothing is counted.

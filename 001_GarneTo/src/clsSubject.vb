@@ -461,10 +461,10 @@ Public Class clsSubject
             lcConn = Nothing
 
         Catch ex As Exception
-            lcComm.Dispose()
+            If lcComm IsNot Nothing Then lcComm.Dispose()
             lcComm = Nothing
-            If lcConn.State = ConnectionState.Open Then lcConn.Close()
-            lcConn.Dispose()
+            If lcConn IsNot Nothing AndAlso lcConn.State = ConnectionState.Open Then lcConn.Close()
+            If lcConn IsNot Nothing Then lcConn.Dispose()
             lcConn = Nothing
             Throw New Exception(Me.GetType.ToString & ".LoadBy: " & ex.Message, ex)
         End Try
@@ -635,10 +635,10 @@ Public Class clsSubject
             lcConn.Dispose()
             lcConn = Nothing
         Catch ex As Exception
-            lcTran.Rollback()
-            lcComm.Dispose()
-            If lcConn.State = ConnectionState.Open Then lcConn.Close()
-            lcConn.Dispose()
+            If lcTran IsNot Nothing Then lcTran.Rollback()
+            If lcComm IsNot Nothing Then lcComm.Dispose()
+            If lcConn IsNot Nothing AndAlso lcConn.State = ConnectionState.Open Then lcConn.Close()
+            If lcConn IsNot Nothing Then lcConn.Dispose()
             lcConn = Nothing
             Throw New Exception(Me.GetType.ToString & ".Delete: " & ex.Message, ex)
         End Try

@@ -248,6 +248,8 @@ Public Class clsSubjectsCol
     ''' the collection without clearing it first.
     ''' </summary>
     Public Sub LoadByidQuestionList(ByVal prmidsQuestion As ArrayList)
+        ' An empty list loads nothing, since an empty In list is not valid SQL.
+        If prmidsQuestion.Count = 0 Then Exit Sub
 
         Dim prmConnection As OleDb.OleDbConnection = Nothing
 
@@ -273,9 +275,7 @@ Public Class clsSubjectsCol
 
             ' Worked example: for ids 5 and 7 the text is " Q.[idQuestion] In (5, 7, ", trimming
             ' gives "Q.[idQuestion] In (5, 7," and dropping the last character removes the
-            ' trailing comma, so the next line yields "Q.[idQuestion] In (5, 7)". An empty list
-            ' leaves only "Q.[idQuestion] In (", whose last character is the parenthesis, so the
-            ' statement ends in "In)", the query fails and the wrapped exception is thrown.
+            ' trailing comma, so the next line yields "Q.[idQuestion] In (5, 7)".
             prmWhere = Trim(prmWhere).Remove(Len(Trim(prmWhere)) - 1)
 
             prmWhere += ")"
@@ -341,7 +341,7 @@ Public Class clsSubjectsCol
 
             prmCommand = Nothing
 
-            If prmConnection.State = ConnectionState.Open Then prmConnection.Close()
+            If prmConnection IsNot Nothing AndAlso prmConnection.State = ConnectionState.Open Then prmConnection.Close()
 
             prmConnection = Nothing
 
@@ -470,11 +470,11 @@ Public Class clsSubjectsCol
 
         Catch ex As Exception
 
-            prmCommand.Dispose()
+            If prmCommand IsNot Nothing Then prmCommand.Dispose()
             prmCommand = Nothing
 
-            If prmConnection.State = ConnectionState.Open Then prmConnection.Close()
-            prmConnection.Dispose()
+            If prmConnection IsNot Nothing AndAlso prmConnection.State = ConnectionState.Open Then prmConnection.Close()
+            If prmConnection IsNot Nothing Then prmConnection.Dispose()
             prmConnection = Nothing
 
             Throw New Exception(Me.[GetType]().ToString() & ".LoadBy: " & ex.Message, ex)

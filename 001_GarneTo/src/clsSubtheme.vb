@@ -227,10 +227,10 @@ Public Class clsSubtheme
         Catch ex As Exception
             If myRd IsNot Nothing Then myRd.Close()
             myRd = Nothing
-            myCmd.Dispose()
+            If myCmd IsNot Nothing Then myCmd.Dispose()
             myCmd = Nothing
-            If myCnn.State = ConnectionState.Open Then myCnn.Close()
-            myCnn.Dispose()
+            If myCnn IsNot Nothing AndAlso myCnn.State = ConnectionState.Open Then myCnn.Close()
+            If myCnn IsNot Nothing Then myCnn.Dispose()
             myCnn = Nothing
             Throw New Exception(Me.GetType.ToString & ".LoadBy: " & ex.Message, ex)
         End Try
@@ -279,10 +279,10 @@ Public Class clsSubtheme
         Catch ex As Exception
             If myRd IsNot Nothing Then myRd.Close()
             myRd = Nothing
-            myCmd.Dispose()
+            If myCmd IsNot Nothing Then myCmd.Dispose()
             myCmd = Nothing
-            If myCnn.State = ConnectionState.Open Then myCnn.Close()
-            myCnn.Dispose()
+            If myCnn IsNot Nothing AndAlso myCnn.State = ConnectionState.Open Then myCnn.Close()
+            If myCnn IsNot Nothing Then myCnn.Dispose()
             myCnn = Nothing
             Throw New Exception(Me.GetType.ToString & ".LoadBy: " & ex.Message, ex)
         End Try

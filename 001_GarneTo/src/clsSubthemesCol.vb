@@ -279,6 +279,8 @@ Public Class clsSubthemesCol
     ''' Loads the distinct subtopics used by the given question ids.
     ''' </summary>
     Public Sub LoadByidQuestionList(ByVal prmidsQuestion As ArrayList)
+        ' An empty list loads nothing, since an empty In list is not valid SQL.
+        If prmidsQuestion.Count = 0 Then Exit Sub
         Dim wlSelectSql As String
         Dim wlConn As OleDbConnection = Nothing
         Dim wlCmd As OleDbCommand = Nothing
@@ -295,7 +297,7 @@ Public Class clsSubthemesCol
             Next
             ' Drops the trailing ", " left by the loop: Trim removes the space and Remove cuts the
             ' comma. For ids 3 and 7 the text becomes "Q.[idQuestion] In (3, 7" before the closing
-            ' bracket is added. This assumes the list holds at least one id.
+            ' bracket is added.
             wlIds = Trim(wlIds).Remove(Len(Trim(wlIds)) - 1)
             wlIds += ")"
 

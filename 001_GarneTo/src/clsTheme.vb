@@ -155,7 +155,7 @@ Public Class clsTheme
         Do While .Read
           wpId = IIf(IsDBNull(.Item("idTheme")), 0, .Item("idTheme"))
           wpSubject.Id = IIf(IsDBNull(.Item("idSubject")), 0, .Item("idSubject"))
-          wpThemeName = IIf(IsDBNull(.Item("ThemeName")), 0, .Item("ThemeName"))
+          wpThemeName = IIf(IsDBNull(.Item("ThemeName")), "", .Item("ThemeName"))
           wpOutOfUse = IIf(IsDBNull(.Item("OutOfUse")), False, .Item("OutOfUse"))
         Loop
         .Close()
@@ -221,11 +221,11 @@ Public Class clsTheme
       cn = Nothing
 
     Catch ex As Exception
-      reader.Close()
+      If reader IsNot Nothing Then reader.Close()
       reader = Nothing
-      cmd.Dispose()
+      If cmd IsNot Nothing Then cmd.Dispose()
       cmd = Nothing
-      If cn.State = ConnectionState.Open Then cn.Close()
+      If cn IsNot Nothing AndAlso cn.State = ConnectionState.Open Then cn.Close()
       cn = Nothing
       Throw New Exception(Me.GetType.ToString & ".LoadBy: " & ex.Message, ex)
     End Try
@@ -270,11 +270,11 @@ Public Class clsTheme
       cn = Nothing
 
     Catch ex As Exception
-      reader.Close()
+      If reader IsNot Nothing Then reader.Close()
       reader = Nothing
-      cmd.Dispose()
+      If cmd IsNot Nothing Then cmd.Dispose()
       cmd = Nothing
-      If cn.State = ConnectionState.Open Then cn.Close()
+      If cn IsNot Nothing AndAlso cn.State = ConnectionState.Open Then cn.Close()
       cn = Nothing
       Throw New Exception(Me.GetType.ToString & ".LoadBy: " & ex.Message, ex)
     End Try
@@ -399,9 +399,9 @@ Public Class clsTheme
       cn.Dispose()
 
     Catch ex As Exception
-      trans.Rollback()
+      If trans IsNot Nothing Then trans.Rollback()
       cmd = Nothing
-      If cn.State = ConnectionState.Open Then
+      If cn IsNot Nothing AndAlso cn.State = ConnectionState.Open Then
         cn.Close()
         cn.Dispose()
       End If

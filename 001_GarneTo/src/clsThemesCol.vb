@@ -257,6 +257,8 @@ Public Class clsThemesCol
     ''' are sent as parameters.
     ''' </summary>
     Public Sub LoadByidQuestionList(ByVal prmidsQuestion As ArrayList)
+        ' An empty list loads nothing, since an empty In list is not valid SQL.
+        If prmidsQuestion.Count = 0 Then Exit Sub
 
         Dim strSQL As String
         Dim objConn As OleDbConnection = Nothing
@@ -274,8 +276,7 @@ Public Class clsThemesCol
             Next
             ' Trim drops the final space and Remove drops the final comma. For three ids, "
             ' Q.[idQuestion] In (?, ?, ?, " becomes "Q.[idQuestion] In (?, ?, ?" and then gets its
-            ' ")". With an empty list no "?" is written, so the SQL ends in "In )", the database
-            ' rejects it and the call throws.
+            ' ")".
             strCriteria = Trim(strCriteria).Remove(Len(Trim(strCriteria)) - 1)
             strCriteria = strCriteria & ")"
 
@@ -324,7 +325,7 @@ Public Class clsThemesCol
         Catch oEx As System.Exception
             objDR = Nothing
             objComm = Nothing
-            If objConn.State = ConnectionState.Open Then objConn.Close()
+            If objConn IsNot Nothing AndAlso objConn.State = ConnectionState.Open Then objConn.Close()
             objConn = Nothing
             Throw New Exception(Me.GetType.ToString & ".LoadByidQuestionList: " _
                                 & oEx.Message, oEx)
@@ -388,9 +389,9 @@ Public Class clsThemesCol
         Catch oEx As System.Exception
             If objDR IsNot Nothing Then objDR.Close()
             objDR = Nothing
-            objComm.Dispose()
+            If objComm IsNot Nothing Then objComm.Dispose()
             objComm = Nothing
-            If objConn.State = ConnectionState.Open Then objConn.Close()
+            If objConn IsNot Nothing AndAlso objConn.State = ConnectionState.Open Then objConn.Close()
             objConn = Nothing
             Throw New Exception(Me.GetType.ToString & ".LoadBy: " _
                                 & oEx.Message, oEx)
@@ -453,9 +454,9 @@ Public Class clsThemesCol
         Catch oEx As System.Exception
             If objDR IsNot Nothing Then objDR.Close()
             objDR = Nothing
-            objComm.Dispose()
+            If objComm IsNot Nothing Then objComm.Dispose()
             objComm = Nothing
-            If objConn.State = ConnectionState.Open Then objConn.Close()
+            If objConn IsNot Nothing AndAlso objConn.State = ConnectionState.Open Then objConn.Close()
             objConn = Nothing
             Throw New Exception(Me.GetType.ToString & ".LoadBy: " _
                                 & oEx.Message, oEx)

@@ -232,6 +232,13 @@ Public Class CatalogTests
         answers.LoadForIdQuestion(idQuestion, "idQuestion")
         Assert.Equal({"x + 1", "x - 1"}, answers.Cast(Of clsAnswer).Select(Function(a) a.AnswerText))
         Assert.Equal({True, False}, answers.Cast(Of clsAnswer).Select(Function(a) a.CorrectAnswer))
+        ' A "+" is stored encoded, and the lookups by text find it.
+        Dim byText As New clsAnswersCol
+        byText.LoadBy("x + 1", idQuestion)
+        Assert.True(Assert.Single(byText.Cast(Of clsAnswer)).CorrectAnswer)
+        Dim found As New clsAnswer
+        found.LoadBy("x + 1")
+        Assert.True(found.CorrectAnswer)
     End Sub
 
     <Fact>
@@ -266,6 +273,19 @@ Public Class CatalogTests
         Dim counted As New clsReadingCol
         counted.LoadReadingCountQuestions()
         Assert.Equal(2UI, Assert.Single(counted.Cast(Of clsReading)).IdQuestion)
+
+        ' Update moves a loaded link to another question; the list lookup matches question ids.
+        Dim link As New clsReading_Question
+        link.Reading.Id = id
+        link.Question.Id = 1
+        link.Load()
+        link.Question.Id = NewQuestion(0, 0, 3)
+        link.Update()
+        Dim links As New clsReading_QuestionCol
+        links.LoadByidQuestionList(New ArrayList From {"1", link.Question.Id.ToString})
+        Assert.Equal(link.Question.Id, Assert.Single(links.Cast(Of clsReading_Question)).Question.Id)
+        links.LoadByidQuestionList(New ArrayList)
+        Assert.Equal(1, links.Count)
     End Sub
 
     <Fact>
@@ -293,6 +313,18 @@ Public Class CatalogTests
         links.Clear()
         links.Load()
         Assert.Equal(0, links.Count)
+    End Sub
+
+    <Fact>
+    Public Sub AFailedOpenIsReportedAsItsOwnError()
+        clsGeneral.ConnectionString = ""
+        Dim theme As New clsTheme
+        Dim calls As Action() = {Sub() theme.LoadBy("Algebra"), AddressOf theme.Delete,
+                                 Sub() Call New clsReferenceTypesCol().LoadBy("Book"), Sub() Call New clsSchool().Save()}
+        For Each failing In calls
+            Dim failure = Assert.Throws(Of Exception)(failing)
+            Assert.IsNotType(Of NullReferenceException)(failure.InnerException)
+        Next
     End Sub
 
 End Class

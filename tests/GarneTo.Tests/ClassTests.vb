@@ -96,6 +96,11 @@ Public Class ClassTests
         Assert.Equal(60.0, weight.Weight)
         Assert.Equal("Algebra A", weight._Class.ClassName)
         Assert.Equal("Exams", weight.EvaluationCategory.Description)
+        Dim byWeight As New clsClass_EvaluationCategoryCol
+        byWeight.WeightDOWN = 59.5
+        byWeight.WeightUP = 60.5
+        WithDecimalComma(Sub() byWeight.LoadBy(_Weight:=True))
+        Assert.Equal(1, byWeight.Count)
         Dim categories As New clsEvaluationCategoryCol
         categories.Load()
         Assert.Equal("EX", Assert.Single(categories.Cast(Of clsEvaluationCategory)).TAG)
@@ -115,6 +120,18 @@ Public Class ClassTests
         Assert.Equal(60.0, row.Class_EvaluationCategory.Weight)
         Assert.Equal("Algebra A", row._Class.ClassName)
         Assert.Equal("", row.TAG)
+
+        ' A fractional weight is written as a number; a row with no category can be deleted.
+        Dim uncategorised As New clsClass_Student
+        uncategorised._Class.Id = 1
+        uncategorised.Student.Id = 2
+        uncategorised.Weight = 2.5
+        WithDecimalComma(AddressOf uncategorised.Save)
+        uncategorised.Weight = 7.5
+        WithDecimalComma(AddressOf uncategorised.Update)
+        Assert.Equal(7.5, CDbl(Scalar("SELECT [Weight] AS value FROM tblClass_Student WHERE [IdStudent] = 2")))
+        uncategorised.Delete()
+        Assert.Equal(1, CInt(Scalar("SELECT COUNT(*) AS value FROM tblClass_Student")))
     End Sub
 
     <Fact>

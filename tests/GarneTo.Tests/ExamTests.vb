@@ -92,7 +92,7 @@ Public Class ExamTests
         row.Weight = 40
         row.StudentsAnswer = "<answer id=""2"">it's?</answer>"
         row.AnswerScore = 0.5
-        row.Update()
+        WithDecimalComma(AddressOf row.Update)
 
         Dim reader As New clsExam_Question
         reader.Exam.Id = idExam
@@ -155,17 +155,17 @@ Public Class ExamTests
         Next
 
         Dim history As New clsHistoryExamsCol
-        history.ValueResult1 = 5
+        history.ValueResult1 = 4.5
         history.ValueResult2 = 9
-        history.LoadBy(_BetweenResults:=True)
+        WithDecimalComma(Sub() history.LoadBy(_BetweenResults:=True))
         Assert.Equal({7.5, 9.0}, history.Cast(Of clsHistoryExam).Select(Function(e) e.Result))
         Assert.Equal("Math", history(0).Subject)
         Assert.Equal("2041", history(0).StudentControlNumber)
 
         Dim exact As New clsHistoryExamsCol
-        exact.Result = 4
-        exact.LoadBy(_Result:=True)
-        Assert.Equal(4UI, Assert.Single(exact.Cast(Of clsHistoryExam)).idExam)
+        exact.Result = 7.5
+        WithDecimalComma(Sub() exact.LoadBy(_Result:=True))
+        Assert.Equal(8UI, Assert.Single(exact.Cast(Of clsHistoryExam)).idExam)
     End Sub
 
     <Fact>
@@ -173,11 +173,11 @@ Public Class ExamTests
         Dim question As New clsHistoryExam_Question
         question.idExam = 7
         question.idQuestion = 3
-        question.Weight = 25
-        question.Save()
+        question.Weight = 25.5
+        WithDecimalComma(AddressOf question.Save)
         question.StudentAnswer = "<a>b</a>"
         question.AnswerScore = 0.75
-        question.UpDate()
+        WithDecimalComma(AddressOf question.UpDate)
         Dim answer As New clsHistoryAnswer
         answer.idExam = 7
         answer.idQuestion = 3
@@ -192,6 +192,20 @@ Public Class ExamTests
         loaded.Load()
         Assert.Equal(0.75F, loaded.AnswerScore)
         Assert.Equal("<a>b</a>", loaded.StudentAnswer)
+        Dim byScore As New clsHistoryExam_QuestionsCol
+        byScore.Weight = 25.5
+        byScore.AnswerScore = 0.75
+        WithDecimalComma(Sub() byScore.LoadBy(Weight:=True, AnswerScore:=True))
+        Assert.Equal(1, byScore.Count)
+        ' UpDate moves a reading's history row to the ids now set.
+        Dim link As New clsHistoryReading_Question
+        link.idExam = 7
+        link.idReading = 2
+        link.idQuestion = 3
+        link.Save()
+        link.idQuestion = 4
+        link.UpDate()
+        Assert.Equal(4, CInt(Scalar("SELECT [idQuestion] AS value FROM tblHistoryReading_Question")))
         Dim answers As New clsHistoryAnswersCol
         answers.idExam = 7
         answers.CorrectAnswer = False

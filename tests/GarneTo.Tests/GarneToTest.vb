@@ -36,6 +36,17 @@ Public MustInherit Class GarneToTest
         End Using
     End Function
 
+    ''' <summary>Runs a call under a culture that writes decimals with a comma, as a Spanish desktop does.</summary>
+    Protected Shared Sub WithDecimalComma(ByVal action As Action)
+        Dim culture = Globalization.CultureInfo.CurrentCulture
+        Globalization.CultureInfo.CurrentCulture = New Globalization.CultureInfo("es-ES")
+        Try
+            action()
+        Finally
+            Globalization.CultureInfo.CurrentCulture = culture
+        End Try
+    End Sub
+
     ''' <summary>Reads one value back with the test's own query.</summary>
     Protected Shared Function Scalar(ByVal sql As String) As Object
         Using cn As New OleDbConnection(clsGeneral.ConnectionString)

@@ -98,6 +98,7 @@ Public Class QuestionBankTests
         status.IdSubject = idSubject
         status.IdTheme = {idTheme}
         status.Load_StatusTheme()
+        status.Load_StatusTheme()   ' a refresh counts afresh
         Assert.Equal(5, status.ThemeTotalQuestions)
         Assert.Equal({2L, 2L, 0L, 1L}, {status.BasicQuestions_Theme, status.IntermediateQuestions_Theme, status.AdvancedQuestions_Theme, status.ComplexQuestions_Theme})
         status.IdSubtheme = {idGraphs}
@@ -181,15 +182,17 @@ Public Class QuestionBankTests
         Assert.Equal({3, 1}, {sliders.NeedBasicQuestions, sliders.NeedIntermediateQuestions})
     End Sub
 
-    Private Shared Function Ordered(ByVal formatTypes As Integer(), ByVal sectionOrder As String(), ByVal random As Boolean) As Integer()
+    Private Shared Function Ordered(ByVal formatTypes As Integer(), ByVal sectionOrder As String(), ByVal random As Boolean,
+                                    Optional ByVal order As clsQuestionOrderForExam = Nothing) As Integer()
         Dim questions As New clsQuestionsCol
         For Each formatType In formatTypes
             Dim question As New clsQuestion
             question.QuestionFormatType = formatType
             questions.Add(question)
         Next
-        Dim order As New clsQuestionOrderForExam
+        order = If(order, New clsQuestionOrderForExam)
         order.QuestionsCol = questions
+        order.SectionOrder.Clear()
         order.SectionOrder.AddRange(sectionOrder)
         order.SectionRandomOrder = random
         order.OrderQuestion()
@@ -200,6 +203,14 @@ Public Class QuestionBankTests
     Public Sub J12_QuestionsAreGroupedInTheSectionOrder()
         Dim sections = {"5", "3", "1", "2", "4", "6", "7", "8", "9", "10", "11", "12"}
         Assert.Equal({5, 3, 3, 1}, Ordered({3, 1, 5, 3}, sections, False))
+
+        ' One object reused: a random order leaves nothing behind for the next default one.
+        Dim reused As New clsQuestionOrderForExam
+        Dim everyType = Enumerable.Range(1, 12).ToArray()
+        For i = 1 To 3
+            Ordered(everyType, sections, True, reused)
+            Assert.Equal(sections.Select(Function(s) CInt(s)), Ordered(everyType, sections, False, reused))
+        Next
     End Sub
 
     <Fact>
