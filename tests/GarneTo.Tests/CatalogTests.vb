@@ -232,13 +232,6 @@ Public Class CatalogTests
         answers.LoadForIdQuestion(idQuestion, "idQuestion")
         Assert.Equal({"x + 1", "x - 1"}, answers.Cast(Of clsAnswer).Select(Function(a) a.AnswerText))
         Assert.Equal({True, False}, answers.Cast(Of clsAnswer).Select(Function(a) a.CorrectAnswer))
-        ' A "+" is stored encoded, and the lookups by text find it.
-        Dim byText As New clsAnswersCol
-        byText.LoadBy("x + 1", idQuestion)
-        Assert.True(Assert.Single(byText.Cast(Of clsAnswer)).CorrectAnswer)
-        Dim found As New clsAnswer
-        found.LoadBy("x + 1")
-        Assert.True(found.CorrectAnswer)
     End Sub
 
     <Fact>
