@@ -5,13 +5,12 @@ namespace HtmlCapture
 {
 
   /// <summary>
-  /// ClassInterface 0 is ClassInterfaceType.None, so no class interface is generated for this type.
-  /// COM clients reach it only through the interfaces listed below, and the order of those
-  /// interfaces matters to the runtime.
+  /// No class interface is generated for this type. COM clients reach it only through the
+  /// interfaces listed below, and the order of those interfaces matters to the runtime.
   /// </summary>
-  [ClassInterface((short) 0)]
+  [ClassInterface(ClassInterfaceType.None)]
   [ComSourceInterfaces(typeof (_ISnapShooterEvents))]
-  [TypeLibType((short) 2)]
+  [TypeLibType(TypeLibTypeFlags.FCanCreate)]
   [Guid("393826F4-98DF-4F12-9C54-7F758F4C0DE9")]
   [ComImport]
   public class SnapShooterClass : ISnapShooter2, SnapShooter, _ISnapShooterEvents_Event, ISnapShooter

@@ -20,12 +20,11 @@ namespace HtmlCapture
     /// </summary>
     public int m_dwCookie;
 
-    public void OnComplete(HtmlCaptureResult a)
+    public void OnComplete(HtmlCaptureResult result)
     {
       if (m_OnCompleteDelegate != null)
       {
-        m_OnCompleteDelegate(a);
-        return;
+        m_OnCompleteDelegate(result);
       }
     }
 
@@ -39,25 +38,22 @@ namespace HtmlCapture
         // The handler must assign c, since it is an out parameter; that value goes back through
         // the ref.
         m_OnErrorDelegate(a, b, out c);
-        return;
       }
     }
 
-    public void OnStatusTextChange(string a)
+    public void OnStatusTextChange(string text)
     {
       if (m_OnStatusTextChangeDelegate != null)
       {
-        m_OnStatusTextChangeDelegate(a);
-        return;
+        m_OnStatusTextChangeDelegate(text);
       }
     }
 
-    public void OnProgressChange(int a)
+    public void OnProgressChange(int progress)
     {
       if (m_OnProgressChangeDelegate != null)
       {
-        m_OnProgressChangeDelegate(a);
-        return;
+        m_OnProgressChangeDelegate(progress);
       }
     }
 
@@ -69,7 +65,6 @@ namespace HtmlCapture
       if (m_OnDrawDelegate != null)
       {
         m_OnDrawDelegate(a, b, c);
-        return;
       }
     }
 

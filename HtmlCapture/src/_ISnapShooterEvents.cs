@@ -17,28 +17,28 @@ namespace HtmlCapture
   public interface _ISnapShooterEvents
   {
     [DispId(1)]
-    void OnComplete([In] HtmlCaptureResult a);
+    void OnComplete([In] HtmlCaptureResult result);
 
     [DispId(2)]
     void OnError([In] int a, [In, MarshalAs(UnmanagedType.BStr)] string b, [In, Out] ref bool c);
 
     [DispId(3)]
-    void OnStatusTextChange([In, MarshalAs(UnmanagedType.BStr)] string a);
+    void OnStatusTextChange([In, MarshalAs(UnmanagedType.BStr)] string text);
 
     [DispId(4)]
-    void OnProgressChange([In] int a);
+    void OnProgressChange([In] int progress);
 
     [DispId(5)]
     void OnDraw([In] int a, [In] int b, [In] int c);
   }
 
-  public delegate void _ISnapShooterEvents_OnCompleteEventHandler(HtmlCaptureResult a);
+  public delegate void _ISnapShooterEvents_OnCompleteEventHandler(HtmlCaptureResult result);
 
   public delegate void _ISnapShooterEvents_OnErrorEventHandler(int a, string b, out bool c);
 
-  public delegate void _ISnapShooterEvents_OnStatusTextChangeEventHandler(string a);
+  public delegate void _ISnapShooterEvents_OnStatusTextChangeEventHandler(string text);
 
-  public delegate void _ISnapShooterEvents_OnProgressChangeEventHandler(int a);
+  public delegate void _ISnapShooterEvents_OnProgressChangeEventHandler(int progress);
 
   public delegate void _ISnapShooterEvents_OnDrawEventHandler(int a, int b, int c);
 

@@ -85,137 +85,137 @@ namespace HtmlCapture
         [DispId(15)]
         void SetZoomRatio([In] float fZoomRatio);
 
-        [DispId(0x10)]
+        [DispId(16)]
         bool GetActiveXEnabled();
 
-        [DispId(0x11)]
+        [DispId(17)]
         void SetActiveXEnabled([In] bool bEnabled);
 
-        [DispId(0x12)]
+        [DispId(18)]
         bool GetImageEnabled();
 
-        [DispId(0x13)]
+        [DispId(19)]
         void SetImageEnabled([In] bool bEnabled);
 
         [DispId(20)]
         bool GetJavaEnabled();
 
-        [DispId(0x15)]
+        [DispId(21)]
         void SetJavaEnabled([In] bool bEnabled);
 
-        [DispId(0x16)]
+        [DispId(22)]
         bool GetScriptEnabled();
 
-        [DispId(0x17)]
+        [DispId(23)]
         void SetScriptEnabled([In] bool bEnabled);
 
-        [DispId(0x18)]
+        [DispId(24)]
         bool GetVideoEnabled();
 
-        [DispId(0x19)]
+        [DispId(25)]
         void SetVideoEnabled([In] bool bEnabled);
 
-        [DispId(0x1a)]
+        [DispId(26)]
         void GetMinBrowserSize(out int pWidth, out int pHeight);
 
-        [DispId(0x1b)]
+        [DispId(27)]
         void SetMinBrowserSize([In] int nWidth, [In] int nHeight);
 
-        [DispId(0x1c)]
+        [DispId(28)]
         void GetClipRect(out int pLeft, out int pTop, out int pWidth, out int pHeight);
 
-        [DispId(0x1d)]
+        [DispId(29)]
         void SetClipRect([In] int nLeft, [In] int nTop, [In] int nWidth, [In] int nHeight);
 
         [DispId(30)]
         void GetThumbSize(out int pWidth, out int pHeight, out bool pKeepRatio);
 
-        [DispId(0x1f)]
+        [DispId(31)]
         void SetThumbSize([In] int nWidth, [In] int nHeight, [In] bool bKeepRatio);
 
-        [DispId(0x20)]
+        [DispId(32)]
         int GetBpp();
 
-        [DispId(0x21)]
+        [DispId(33)]
         void SetBpp([In] int nBpp);
 
-        [DispId(0x22)]
+        [DispId(34)]
         void GetDPI(out int pDpiX, out int pDpiY);
 
-        [DispId(0x23)]
+        [DispId(35)]
         void SetDPI([In] int nDpiX, [In] int nDpiY);
 
         /// <summary>
         /// Quality is a byte, so it is limited to 0–255.
         /// </summary>
-        [DispId(0x24)]
+        [DispId(36)]
         byte GetJpegQuality();
 
-        [DispId(0x25)]
+        [DispId(37)]
         void SetJpegQuality([In] byte nQuality);
 
         /// <summary>
         /// The encoder values must match the native enumeration numerically.
         /// </summary>
-        [DispId(0x26)]
+        [DispId(38)]
         HtmlCaptureTiffEncoder GetTiffEncoder();
 
-        [DispId(0x27)]
+        [DispId(39)]
         void SetTiffEncoder([In] HtmlCaptureTiffEncoder nEncoder);
 
         [DispId(40)]
         HtmlCaptureGifEncoder GetGifEncoder();
 
-        [DispId(0x29)]
+        [DispId(41)]
         void SetGifEncoder([In] HtmlCaptureGifEncoder nEncoder);
 
-        [DispId(0x2c)]
+        [DispId(44)]
         HtmlCaptureDitherMethod GetDitherMethod();
 
-        [DispId(0x2d)]
+        [DispId(45)]
         void SetDitherMethod([In] HtmlCaptureDitherMethod nMethod);
 
-        [DispId(0x2e)]
+        [DispId(46)]
         int GetThreshold();
 
-        [DispId(0x2f)]
+        [DispId(47)]
         void SetThreshold([In] int nThreshold);
 
-        [DispId(0x30)]
+        [DispId(48)]
         bool GetErrorDiffusion();
 
-        [DispId(0x31)]
+        [DispId(49)]
         void SetErrorDiffusion([In] bool bErrorDiff);
 
-        [DispId(0x32)]
+        [DispId(50)]
         bool GetOptimalPalette();
 
-        [DispId(0x33)]
+        [DispId(51)]
         void SetOptimalPalette([In] bool bOptimalPal);
 
-        [DispId(0x34)]
+        [DispId(52)]
         bool GetGrayScale();
 
-        [DispId(0x35)]
+        [DispId(53)]
         void SetGrayScale([In] bool bGrayScale);
 
-        [DispId(0x36)]
+        [DispId(54)]
         bool GetBlackAndWhite();
 
-        [DispId(0x37)]
+        [DispId(55)]
         void SetBlackAndWhite([In] bool bBAndW);
 
-        [DispId(0x38)]
+        [DispId(56)]
         HtmlCaptureInterpolationMode GetInterpolationMode();
 
-        [DispId(0x39)]
+        [DispId(57)]
         void SetInterpolationMode([In] HtmlCaptureInterpolationMode nMode);
 
-        [DispId(0x3a)]
+        [DispId(58)]
         [return: MarshalAs(UnmanagedType.BStr)]
         string GetDocumentTitle();
 
-        [DispId(0x3b)]
+        [DispId(59)]
         [return: MarshalAs(UnmanagedType.BStr)]
         string GetDocumentSource();
 
@@ -223,56 +223,56 @@ namespace HtmlCapture
         [return: MarshalAs(UnmanagedType.Struct)]
         object GetDocumentLinks();
 
-        [DispId(0x3d)]
+        [DispId(61)]
         [return: MarshalAs(UnmanagedType.Struct)]
         object GetDocumentFrames();
 
-        [DispId(0x3e)]
+        [DispId(62)]
         [return: MarshalAs(UnmanagedType.BStr)]
         string GetDocumentText();
 
         /// <summary>
         /// The document is returned as an IDispatch-backed object for late-bound use.
         /// </summary>
-        [DispId(0x3f)]
+        [DispId(63)]
         [return: MarshalAs(UnmanagedType.IDispatch)]
         object GetHtmlDocument();
 
-        [DispId(0x40)]
+        [DispId(64)]
         [return: MarshalAs(UnmanagedType.BStr)]
         string GetStartupScript();
 
-        [DispId(0x41)]
+        [DispId(65)]
         void SetStartupScript([In, MarshalAs(UnmanagedType.BStr)] string strScript);
 
-        [DispId(0x42)]
+        [DispId(66)]
         [return: MarshalAs(UnmanagedType.BStr)]
         string GetCookies();
 
         /// <summary>
         /// A string passed by value as a BStr is input only, with or without [In].
         /// </summary>
-        [DispId(0x43)]
+        [DispId(67)]
         void SetCookies([MarshalAs(UnmanagedType.BStr)] string strUrl, [In, MarshalAs(UnmanagedType.BStr)] string strCookies);
 
         /// <summary>
         /// The index is a string key, not a number.
         /// </summary>
-        [DispId(0x44)]
+        [DispId(68)]
         [return: MarshalAs(UnmanagedType.BStr)]
         string GetReserved([MarshalAs(UnmanagedType.BStr)] string strIdx);
 
-        [DispId(0x45)]
+        [DispId(69)]
         void SetReserved([MarshalAs(UnmanagedType.BStr)] string strIdx, [In, MarshalAs(UnmanagedType.BStr)] string newVal);
 
         [DispId(70)]
         void SetRegInfo([In, MarshalAs(UnmanagedType.BStr)] string strUserName, [In, MarshalAs(UnmanagedType.BStr)] string strRegCode);
 
-        [DispId(0x47)]
+        [DispId(71)]
         [return: MarshalAs(UnmanagedType.BStr)]
         string GetPostData();
 
-        [DispId(0x48)]
+        [DispId(72)]
         void SetPostData([In, MarshalAs(UnmanagedType.BStr)] string strPostData);
 
         /// <summary>

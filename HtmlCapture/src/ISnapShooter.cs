@@ -69,102 +69,102 @@ namespace HtmlCapture
         float GetZoomRatio();
         [MethodImpl(MethodImplOptions.InternalCall), DispId(15)]
         void SetZoomRatio([In] float fZoomRatio);
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x10)]
+        [MethodImpl(MethodImplOptions.InternalCall), DispId(16)]
         bool GetActiveXEnabled();
-        [DispId(0x11), MethodImpl(MethodImplOptions.InternalCall)]
+        [DispId(17), MethodImpl(MethodImplOptions.InternalCall)]
         void SetActiveXEnabled([In] bool bEnabled);
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x12)]
+        [MethodImpl(MethodImplOptions.InternalCall), DispId(18)]
         bool GetImageEnabled();
-        [DispId(0x13), MethodImpl(MethodImplOptions.InternalCall)]
+        [DispId(19), MethodImpl(MethodImplOptions.InternalCall)]
         void SetImageEnabled([In] bool bEnabled);
         [DispId(20), MethodImpl(MethodImplOptions.InternalCall)]
         bool GetJavaEnabled();
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x15)]
+        [MethodImpl(MethodImplOptions.InternalCall), DispId(21)]
         void SetJavaEnabled([In] bool bEnabled);
-        [DispId(0x16), MethodImpl(MethodImplOptions.InternalCall)]
+        [DispId(22), MethodImpl(MethodImplOptions.InternalCall)]
         bool GetScriptEnabled();
-        [DispId(0x17), MethodImpl(MethodImplOptions.InternalCall)]
+        [DispId(23), MethodImpl(MethodImplOptions.InternalCall)]
         void SetScriptEnabled([In] bool bEnabled);
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x18)]
+        [MethodImpl(MethodImplOptions.InternalCall), DispId(24)]
         bool GetVideoEnabled();
-        [DispId(0x19), MethodImpl(MethodImplOptions.InternalCall)]
+        [DispId(25), MethodImpl(MethodImplOptions.InternalCall)]
         void SetVideoEnabled([In] bool bEnabled);
         /// <summary>
         /// Size and rectangle getters return through out parameters in the order declared; callers
         /// must pass variables in that same order.
         /// </summary>
-        [DispId(0x1a), MethodImpl(MethodImplOptions.InternalCall)]
+        [DispId(26), MethodImpl(MethodImplOptions.InternalCall)]
         void GetMinBrowserSize(out int pWidth, out int pHeight);
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x1b)]
+        [MethodImpl(MethodImplOptions.InternalCall), DispId(27)]
         void SetMinBrowserSize([In] int nWidth, [In] int nHeight);
-        [DispId(0x1c), MethodImpl(MethodImplOptions.InternalCall)]
+        [DispId(28), MethodImpl(MethodImplOptions.InternalCall)]
         void GetClipRect(out int pLeft, out int pTop, out int pWidth, out int pHeight);
-        [DispId(0x1d), MethodImpl(MethodImplOptions.InternalCall)]
+        [DispId(29), MethodImpl(MethodImplOptions.InternalCall)]
         void SetClipRect([In] int nLeft, [In] int nTop, [In] int nWidth, [In] int nHeight);
         [MethodImpl(MethodImplOptions.InternalCall), DispId(30)]
         void GetThumbSize(out int pWidth, out int pHeight, out bool pKeepRatio);
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x1f)]
+        [MethodImpl(MethodImplOptions.InternalCall), DispId(31)]
         void SetThumbSize([In] int nWidth, [In] int nHeight, [In] bool bKeepRatio);
-        [DispId(0x20), MethodImpl(MethodImplOptions.InternalCall)]
+        [DispId(32), MethodImpl(MethodImplOptions.InternalCall)]
         int GetBpp();
-        [DispId(0x21), MethodImpl(MethodImplOptions.InternalCall)]
+        [DispId(33), MethodImpl(MethodImplOptions.InternalCall)]
         void SetBpp([In] int nBpp);
-        [DispId(0x22), MethodImpl(MethodImplOptions.InternalCall)]
+        [DispId(34), MethodImpl(MethodImplOptions.InternalCall)]
         void GetDPI(out int pDpiX, out int pDpiY);
-        [DispId(0x23), MethodImpl(MethodImplOptions.InternalCall)]
+        [DispId(35), MethodImpl(MethodImplOptions.InternalCall)]
         void SetDPI([In] int nDpiX, [In] int nDpiY);
         /// <summary>
         /// Quality is a single byte, so values outside 0 to 255 cannot be passed through this
         /// signature.
         /// </summary>
-        [DispId(0x24), MethodImpl(MethodImplOptions.InternalCall)]
+        [DispId(36), MethodImpl(MethodImplOptions.InternalCall)]
         byte GetJpegQuality();
-        [DispId(0x25), MethodImpl(MethodImplOptions.InternalCall)]
+        [DispId(37), MethodImpl(MethodImplOptions.InternalCall)]
         void SetJpegQuality([In] byte nQuality);
         /// <summary>
         /// The enum types marshal as their underlying integer, so their member values must equal
         /// the component's constants.
         /// </summary>
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x26)]
+        [MethodImpl(MethodImplOptions.InternalCall), DispId(38)]
         HtmlCaptureTiffEncoder GetTiffEncoder();
-        [DispId(0x27), MethodImpl(MethodImplOptions.InternalCall)]
+        [DispId(39), MethodImpl(MethodImplOptions.InternalCall)]
         void SetTiffEncoder([In] HtmlCaptureTiffEncoder nEncoder);
         [DispId(40), MethodImpl(MethodImplOptions.InternalCall)]
         HtmlCaptureGifEncoder GetGifEncoder();
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x29)]
+        [MethodImpl(MethodImplOptions.InternalCall), DispId(41)]
         void SetGifEncoder([In] HtmlCaptureGifEncoder nEncoder);
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x2c)]
+        [MethodImpl(MethodImplOptions.InternalCall), DispId(44)]
         HtmlCaptureDitherMethod GetDitherMethod();
-        [DispId(0x2d), MethodImpl(MethodImplOptions.InternalCall)]
+        [DispId(45), MethodImpl(MethodImplOptions.InternalCall)]
         void SetDitherMethod([In] HtmlCaptureDitherMethod nMethod);
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x2e)]
+        [MethodImpl(MethodImplOptions.InternalCall), DispId(46)]
         int GetThreshold();
-        [DispId(0x2f), MethodImpl(MethodImplOptions.InternalCall)]
+        [DispId(47), MethodImpl(MethodImplOptions.InternalCall)]
         void SetThreshold([In] int nThreshold);
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x30)]
+        [MethodImpl(MethodImplOptions.InternalCall), DispId(48)]
         bool GetErrorDiffusion();
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x31)]
+        [MethodImpl(MethodImplOptions.InternalCall), DispId(49)]
         void SetErrorDiffusion([In] bool bErrorDiff);
         [MethodImpl(MethodImplOptions.InternalCall), DispId(50)]
         bool GetOptimalPalette();
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x33)]
+        [MethodImpl(MethodImplOptions.InternalCall), DispId(51)]
         void SetOptimalPalette([In] bool bOptimalPal);
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x34)]
+        [MethodImpl(MethodImplOptions.InternalCall), DispId(52)]
         bool GetGrayScale();
-        [DispId(0x35), MethodImpl(MethodImplOptions.InternalCall)]
+        [DispId(53), MethodImpl(MethodImplOptions.InternalCall)]
         void SetGrayScale([In] bool bGrayScale);
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x36)]
+        [MethodImpl(MethodImplOptions.InternalCall), DispId(54)]
         bool GetBlackAndWhite();
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x37)]
+        [MethodImpl(MethodImplOptions.InternalCall), DispId(55)]
         void SetBlackAndWhite([In] bool bBAndW);
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x38)]
+        [MethodImpl(MethodImplOptions.InternalCall), DispId(56)]
         HtmlCaptureInterpolationMode GetInterpolationMode();
-        [DispId(0x39), MethodImpl(MethodImplOptions.InternalCall)]
+        [DispId(57), MethodImpl(MethodImplOptions.InternalCall)]
         void SetInterpolationMode([In] HtmlCaptureInterpolationMode nMode);
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x3a)]
+        [MethodImpl(MethodImplOptions.InternalCall), DispId(58)]
         [return: MarshalAs(UnmanagedType.BStr)]
         string GetDocumentTitle();
-        [DispId(0x3b), MethodImpl(MethodImplOptions.InternalCall)]
+        [DispId(59), MethodImpl(MethodImplOptions.InternalCall)]
         [return: MarshalAs(UnmanagedType.BStr)]
         string GetDocumentSource();
         /// <summary>
@@ -175,46 +175,46 @@ namespace HtmlCapture
         [DispId(60), MethodImpl(MethodImplOptions.InternalCall)]
         object GetDocumentLinks();
         [return: MarshalAs(UnmanagedType.Struct)]
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x3d)]
+        [MethodImpl(MethodImplOptions.InternalCall), DispId(61)]
         object GetDocumentFrames();
         [return: MarshalAs(UnmanagedType.BStr)]
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x3e)]
+        [MethodImpl(MethodImplOptions.InternalCall), DispId(62)]
         string GetDocumentText();
         /// <summary>
         /// The live document crosses as IDispatch, so it is reached through late binding unless
         /// cast to a known interface.
         /// </summary>
         [return: MarshalAs(UnmanagedType.IDispatch)]
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x3f)]
+        [MethodImpl(MethodImplOptions.InternalCall), DispId(63)]
         object GetHtmlDocument();
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x40)]
+        [MethodImpl(MethodImplOptions.InternalCall), DispId(64)]
         [return: MarshalAs(UnmanagedType.BStr)]
         string GetStartupScript();
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x41)]
+        [MethodImpl(MethodImplOptions.InternalCall), DispId(65)]
         void SetStartupScript([In, MarshalAs(UnmanagedType.BStr)] string strScript);
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x42)]
+        [MethodImpl(MethodImplOptions.InternalCall), DispId(66)]
         [return: MarshalAs(UnmanagedType.BStr)]
         string GetCookies();
         /// <summary>
         /// The first parameter lacks In, unlike most string parameters here; the BStr marshalling
         /// is the same either way for a by-value string.
         /// </summary>
-        [DispId(0x43), MethodImpl(MethodImplOptions.InternalCall)]
+        [DispId(67), MethodImpl(MethodImplOptions.InternalCall)]
         void SetCookies([MarshalAs(UnmanagedType.BStr)] string strUrl, [In, MarshalAs(UnmanagedType.BStr)] string strCookies);
         /// <summary>
         /// Reserved entries are keyed by a string index and read back as strings.
         /// </summary>
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x44)]
+        [MethodImpl(MethodImplOptions.InternalCall), DispId(68)]
         [return: MarshalAs(UnmanagedType.BStr)]
         string GetReserved([MarshalAs(UnmanagedType.BStr)] string strIdx);
-        [DispId(0x45), MethodImpl(MethodImplOptions.InternalCall)]
+        [DispId(69), MethodImpl(MethodImplOptions.InternalCall)]
         void SetReserved([MarshalAs(UnmanagedType.BStr)] string strIdx, [In, MarshalAs(UnmanagedType.BStr)] string newVal);
         [DispId(70), MethodImpl(MethodImplOptions.InternalCall)]
         void SetRegInfo([In, MarshalAs(UnmanagedType.BStr)] string strUserName, [In, MarshalAs(UnmanagedType.BStr)] string strRegCode);
-        [DispId(0x47), MethodImpl(MethodImplOptions.InternalCall)]
+        [DispId(71), MethodImpl(MethodImplOptions.InternalCall)]
         [return: MarshalAs(UnmanagedType.BStr)]
         string GetPostData();
-        [MethodImpl(MethodImplOptions.InternalCall), DispId(0x48)]
+        [MethodImpl(MethodImplOptions.InternalCall), DispId(72)]
         void SetPostData([In, MarshalAs(UnmanagedType.BStr)] string strPostData);
     }
 }
