@@ -198,10 +198,6 @@ Public Class clsCroupier
         Dim lpConexion As OleDbConnection
         Dim lpLector As OleDbDataReader
         Dim lpSQL As String
-        Dim lpResultado As String
-
-        lpSQL = ""
-        lpResultado = ""
 
         ' Totalizador de preguntas disponibles
         wpTotalPreguntasDisponibles = 0
@@ -239,7 +235,7 @@ Public Class clsCroupier
                         & "        Q.[ObligatedInclusion]  " _
                     & "FROM       tblQuestion As Q  " _
                     & "WHERE    Q.[OutOfUse] = 0  " _
-                    & "AND      Q.[IdTheme] IN (" + NormalizaLista(wpIdTema.ToString) + ")  " _
+                    & "AND      Q.[IdTheme] IN (" + NormalizaLista(wpIdTema) + ")  " _
                     & "AND      Q.[QuestionFormatType] IN (" + NormalizaLista(wpIdFormatoPregunta) + ")  " _
                     & "AND      Q.[idQuestion] NOT IN (SELECT DISTINCT RQ.[idQuestion] FROM tblReading_Question As RQ)  " _
                     & "ORDER BY Q.[ComplexityLevel]"
@@ -251,7 +247,7 @@ Public Class clsCroupier
                         & "        Q.[ObligatedInclusion]  " _
                    & "FROM       tblQuestion As Q   " _
                    & "WHERE    Q.[OutOfUse] = 0  " _
-                   & "AND      Q.[IdSubTheme] IN (" + NormalizaLista(wpIdSubTema.ToString) + ")  " _
+                   & "AND      Q.[IdSubTheme] IN (" + NormalizaLista(wpIdSubTema) + ")  " _
                    & "AND      Q.[QuestionFormatType] IN (" + NormalizaLista(wpIdFormatoPregunta) + ")  " _
                    & "AND      Q.[idQuestion] NOT IN (SELECT DISTINCT RQ.[idQuestion] FROM tblReading_Question As RQ)  " _
                    & "ORDER BY Q.[ComplexityLevel] "
@@ -272,7 +268,7 @@ Public Class clsCroupier
         End Select
 
         ' Conectar y procesar los datos
-        lpConexion = New OleDb.OleDbConnection
+        lpConexion = New OleDbConnection
 
         lpConexion.ConnectionString = wpConnectionString
         lpConexion.Open()
@@ -304,7 +300,7 @@ Public Class clsCroupier
             lpConexion.Close()
         End Try
 
-        wpResultado = lpResultado
+        wpResultado = ""
 
     End Sub
 
@@ -460,7 +456,7 @@ Public Class clsCroupier
         Dim lpIndiceSuperiorEncontrado As Int32
         Dim lpBanderaLimiteInferiorEncontrado As Boolean
         Dim lpBanderaLimiteSuperiorEncontrado As Boolean
-        Dim lpRandomPosHistorical As Int32
+        Dim lpIdPreguntaElegida As Int32
         Dim lpCantidadRegistrosRandom As Int32
         Dim lpPosicionRandomDentroRango As Int32
 
@@ -469,7 +465,7 @@ Public Class clsCroupier
         lpBanderaLimiteInferiorEncontrado = False
         lpBanderaLimiteSuperiorEncontrado = False
 
-        lpRandomPosHistorical = 0
+        lpIdPreguntaElegida = 0
         lpCantidadRegistrosRandom = 0
 
         ' -----------------------------------------------------------------------------------
@@ -526,7 +522,7 @@ Public Class clsCroupier
 
                 ' Verificar que la pregunta no haya sido seleccionada y si no utilizarla.
                 If Not waPreguntasDisponibles(lpIndiceInferiorEncontrado + lpPosicionRandomDentroRango).AllReadyUsedInExam Then
-                    lpRandomPosHistorical = waPreguntasDisponibles(lpIndiceInferiorEncontrado + lpPosicionRandomDentroRango).idQuestion
+                    lpIdPreguntaElegida = waPreguntasDisponibles(lpIndiceInferiorEncontrado + lpPosicionRandomDentroRango).idQuestion
                     waPreguntasDisponibles(lpIndiceInferiorEncontrado + lpPosicionRandomDentroRango).AllReadyUsedInExam = True
                     ' Setting the counter to 10 makes Next step it to 11, so the loop ends right
                     ' after the first hit. With no hit it makes at most 11 random tries.
@@ -535,17 +531,17 @@ Public Class clsCroupier
             Next lpCiclo
             ' All 11 tries landed on used entries. Scan the run from top to bottom and take the
             ' first unused one, or leave 0 if none is left.
-            If lpRandomPosHistorical = 0 Then
+            If lpIdPreguntaElegida = 0 Then
                 ' Revision Exhaustiva, de máximo al mínimo en el rango para encontrar alguna pregunta disponible
                 For lpCiclo = lpIndiceSuperiorEncontrado To lpIndiceInferiorEncontrado Step -1
                     If Not waPreguntasDisponibles(lpCiclo).AllReadyUsedInExam Then
-                        lpRandomPosHistorical = waPreguntasDisponibles(lpCiclo).idQuestion
+                        lpIdPreguntaElegida = waPreguntasDisponibles(lpCiclo).idQuestion
                         waPreguntasDisponibles(lpCiclo).AllReadyUsedInExam = True
                         Exit For
                     End If
                 Next lpCiclo
             End If
-            Return lpRandomPosHistorical
+            Return lpIdPreguntaElegida
         End If
 
     End Function
@@ -561,14 +557,11 @@ Public Class clsCroupier
         Dim lpIndiceInferiorAEvaluar As Int32
         Dim lpIndiceSuperiorAEvaluar As Int32
 
-        Dim lpRandomPosHistorical As Int32
+        Dim lpIdPreguntaElegida As Int32
         Dim lpCantidadRegistrosRandom As Int32
         Dim lpPosicionRandomDentroRango As Int32
 
-        lpIndiceInferiorAEvaluar = 0
-        lpIndiceSuperiorAEvaluar = 0
-
-        lpRandomPosHistorical = 0
+        lpIdPreguntaElegida = 0
         lpCantidadRegistrosRandom = 0
 
         ' Determinar los Valores Válidos para Hacer el Random 
@@ -588,22 +581,22 @@ Public Class clsCroupier
                 lpPosicionRandomDentroRango = lpCantidadRegistrosRandom * Rnd()
                 ' Verificar que la pregunta no haya sido seleccionada y si no utilizarla.
                 If Not waPreguntasDisponibles(lpIndiceInferiorAEvaluar + lpPosicionRandomDentroRango).AllReadyUsedInExam Then
-                    lpRandomPosHistorical = waPreguntasDisponibles(lpIndiceInferiorAEvaluar + lpPosicionRandomDentroRango).idQuestion
+                    lpIdPreguntaElegida = waPreguntasDisponibles(lpIndiceInferiorAEvaluar + lpPosicionRandomDentroRango).idQuestion
                     waPreguntasDisponibles(lpIndiceInferiorAEvaluar + lpPosicionRandomDentroRango).AllReadyUsedInExam = True
                     lpCiclo = 10
                 End If
             Next lpCiclo
-            If lpRandomPosHistorical = 0 Then
+            If lpIdPreguntaElegida = 0 Then
                 ' Revision Exhaustiva, de máximo al mínimo en el rango para encontrar alguna pregunta disponible
                 For lpCiclo = lpIndiceSuperiorAEvaluar To lpIndiceInferiorAEvaluar Step -1
                     If Not waPreguntasDisponibles(lpCiclo).AllReadyUsedInExam Then
-                        lpRandomPosHistorical = waPreguntasDisponibles(lpCiclo).idQuestion
+                        lpIdPreguntaElegida = waPreguntasDisponibles(lpCiclo).idQuestion
                         waPreguntasDisponibles(lpCiclo).AllReadyUsedInExam = True
                         Exit For
                     End If
                 Next
             End If
-            Return lpRandomPosHistorical
+            Return lpIdPreguntaElegida
         End If
 
     End Function
@@ -652,10 +645,6 @@ Public Class clsCroupier
         Dim lpConexion As OleDbConnection
         Dim lpLector As OleDbDataReader
         Dim lpSQL As String
-        Dim lpResultado As String
-
-        lpSQL = ""
-        lpResultado = ""
 
         ' Totalizador de preguntas disponibles
         wpTotalPreguntasDisponibles = 0
@@ -686,7 +675,7 @@ Public Class clsCroupier
                         & "        Q.[IncludesImage]  " _
                     & "FROM       tblQuestion As Q  " _
                     & "WHERE    Q.[OutOfUse] = 0  " _
-                    & "AND      Q.[IdTheme] IN (" + NormalizaLista(wpIdTema.ToString) + ")  " _
+                    & "AND      Q.[IdTheme] IN (" + NormalizaLista(wpIdTema) + ")  " _
                     & "AND      Q.[QuestionFormatType] IN (" + NormalizaLista(wpIdFormatoPregunta) + ")  " _
                     & "AND      Q.[idQuestion] NOT IN (SELECT DISTINCT RQ.[idQuestion] FROM tblReading_Question As RQ)  " _
                     & "ORDER BY Q.[ComplexityLevel]"
@@ -699,7 +688,7 @@ Public Class clsCroupier
                         & "        Q.[IncludesImage]  " _
                    & "FROM       tblQuestion As Q   " _
                    & "WHERE    Q.[OutOfUse] = 0  " _
-                   & "AND      Q.[IdSubTheme] IN (" + NormalizaLista(wpIdSubTema.ToString) + ")  " _
+                   & "AND      Q.[IdSubTheme] IN (" + NormalizaLista(wpIdSubTema) + ")  " _
                    & "AND      Q.[QuestionFormatType] IN (" + NormalizaLista(wpIdFormatoPregunta) + ")  " _
                    & "AND      Q.[idQuestion] NOT IN (SELECT DISTINCT RQ.[idQuestion] FROM tblReading_Question As RQ)  " _
                    & "ORDER BY Q.[ComplexityLevel] "
@@ -718,7 +707,7 @@ Public Class clsCroupier
         End Select
 
         ' Conectar y procesar los datos
-        lpConexion = New OleDb.OleDbConnection
+        lpConexion = New OleDbConnection
 
         lpConexion.ConnectionString = wpConnectionString
         lpConexion.Open()
@@ -766,7 +755,7 @@ Public Class clsCroupier
             lpConexion.Close()
         End Try
 
-        wpResultado = lpResultado
+        wpResultado = ""
 
     End Sub
     ' ************************************************************************************
