@@ -1,4 +1,4 @@
-Imports OleData = System.Data.OleDb
+Imports System.Data.OleDb
 
 ''' <summary>
 ''' Typed collection of clsAnswer over CollectionBase. Every Load method appends to the current
@@ -148,10 +148,10 @@ Public Class clsAnswersCol
     ''' </summary>
     Public Sub Load()
         '   Designed to run directly. Load everything
-        Dim prmQuery As String = wpSelectQry
-        Dim cnn As New OleData.OleDbConnection(clsGeneral.ConnectionString)
-        Dim cmd As New OleData.OleDbCommand(prmQuery, cnn)
-        Dim dr As OleData.OleDbDataReader
+        Dim SelectQuery As String = wpSelectQry
+        Dim cnn As New OleDbConnection(clsGeneral.ConnectionString)
+        Dim cmd As New OleDbCommand(SelectQuery, cnn)
+        Dim dr As OleDbDataReader
         cmd.CommandType = CommandType.Text
 
         Try
@@ -201,24 +201,24 @@ Public Class clsAnswersCol
     ''' names.
     ''' </summary>
     Public Sub LoadForIdQuestion(ByVal wpIdQuestion As UInteger, ByVal wpOrderByName As String)
-        Dim wpQuery As String = wpSelectQryForIdQuestion
+        Dim SelectQuery As String = wpSelectQryForIdQuestion
         ' The id is formatted in before ORDER BY is appended, because the clause has to follow the
         ' WHERE. A UInteger renders as digits only.
-        wpQuery = String.Format(wpQuery, wpIdQuestion.ToString)
+        SelectQuery = String.Format(SelectQuery, wpIdQuestion.ToString)
         ' Any other value, including Nothing, appends no ORDER BY, and the row order is then up to
         ' the database. The "idQuestion" case orders by [idAnswer].
         Select Case wpOrderByName
             Case "idQuestion"
-                wpQuery &= " ORDER BY [idAnswer] "
+                SelectQuery &= " ORDER BY [idAnswer] "
             Case "PairUnion AND Sequence"
-                wpQuery &= " ORDER BY [PairUnion],[Sequence] "
+                SelectQuery &= " ORDER BY [PairUnion],[Sequence] "
             Case "Sequence"
-                wpQuery &= " ORDER BY [Sequence] "
+                SelectQuery &= " ORDER BY [Sequence] "
         End Select
 
-        Dim cnn As New OleData.OleDbConnection(clsGeneral.ConnectionString)
-        Dim cmd As New OleData.OleDbCommand(wpQuery, cnn)
-        Dim dr As OleData.OleDbDataReader
+        Dim cnn As New OleDbConnection(clsGeneral.ConnectionString)
+        Dim cmd As New OleDbCommand(SelectQuery, cnn)
+        Dim dr As OleDbDataReader
         cmd.CommandType = CommandType.Text
 
         Try
@@ -337,9 +337,9 @@ Public Class clsAnswersCol
     ''' </summary>
     Public Sub LoadBy(ByVal prmAnswerText As String)
         Dim _Answer As clsAnswer = Nothing
-        Dim Command As OleData.OleDbCommand = Nothing
-        Dim Connection As OleData.OleDbConnection = Nothing
-        Dim Reader As OleData.OleDbDataReader = Nothing
+        Dim Command As OleDbCommand = Nothing
+        Dim Connection As OleDbConnection = Nothing
+        Dim Reader As OleDbDataReader = Nothing
         Dim SelectQuery As String
         ' " 1 = 1 " lets every added condition start with AND.
         Dim SqlWhere As String = " 1 = 1 "
@@ -350,8 +350,8 @@ Public Class clsAnswersCol
 
             SelectQuery = wpSelectBy
             SelectQuery = String.Format(SelectQuery, SqlWhere)
-            Connection = New OleData.OleDbConnection(clsGeneral.ConnectionString)
-            Command = New OleData.OleDbCommand(SelectQuery, Connection)
+            Connection = New OleDbConnection(clsGeneral.ConnectionString)
+            Command = New OleDbCommand(SelectQuery, Connection)
             Command.CommandType = System.Data.CommandType.Text
             ' OLE DB matches ? markers by position, not by name. This value binds to the only ? in
             ' the condition, and any marker added later must follow the same order.
@@ -399,9 +399,9 @@ Public Class clsAnswersCol
     ''' </summary>
     Public Sub LoadBy(ByVal prmAnswerText As String, ByVal prmidQuestion As UInteger)
         Dim _Answer As clsAnswer = Nothing
-        Dim Command As OleData.OleDbCommand = Nothing
-        Dim Connection As OleData.OleDbConnection = Nothing
-        Dim Reader As OleData.OleDbDataReader = Nothing
+        Dim Command As OleDbCommand = Nothing
+        Dim Connection As OleDbConnection = Nothing
+        Dim Reader As OleDbDataReader = Nothing
         Dim SelectQuery As String
         Dim SqlWhere As String = " 1 = 1 "
         SelectQuery = ""
@@ -413,8 +413,8 @@ Public Class clsAnswersCol
 
             SelectQuery = wpSelectBy
             SelectQuery = String.Format(SelectQuery, SqlWhere)
-            Connection = New OleData.OleDbConnection(clsGeneral.ConnectionString)
-            Command = New OleData.OleDbCommand(SelectQuery, Connection)
+            Connection = New OleDbConnection(clsGeneral.ConnectionString)
+            Command = New OleDbCommand(SelectQuery, Connection)
             Command.CommandType = System.Data.CommandType.Text
             Command.Parameters.AddWithValue("?", prmAnswerText.Replace("+", "&plus;"))
             Connection.Open()

@@ -214,7 +214,7 @@ Public Class clsExam_QuestionsCol
 
         ' Conjunto de datos
         Dim objReader As OleDbDataReader
-        Dim ObvavanExam_Question As clsExam_Question
+        Dim objExam_Question As clsExam_Question
         Dim objException As Exception
 
         ' Comandos.
@@ -244,38 +244,38 @@ Public Class clsExam_QuestionsCol
                 While .Read
                     ' A new object is created for every row. Items already in the collection are
                     ' kept, so Load appends to it.
-                    ObvavanExam_Question = New clsExam_Question
+                    objExam_Question = New clsExam_Question
 
 
                     ' Conffigura los Objetos
-                    ObvavanExam_Question.Exam.Id = IIf(IsDBNull(.Item("idExam")) = True, 0, .Item("idExam"))
-                    ObvavanExam_Question.Question.Id = IIf(IsDBNull(.Item("idQuestion")) = True, 0, .Item("idQuestion"))
-                    ObvavanExam_Question.Answer.Id = IIf(IsDBNull(.Item("idAnswer")) = True, 0, .Item("idAnswer"))
+                    objExam_Question.Exam.Id = IIf(IsDBNull(.Item("idExam")) = True, 0, .Item("idExam"))
+                    objExam_Question.Question.Id = IIf(IsDBNull(.Item("idQuestion")) = True, 0, .Item("idQuestion"))
+                    objExam_Question.Answer.Id = IIf(IsDBNull(.Item("idAnswer")) = True, 0, .Item("idAnswer"))
 
-                    ObvavanExam_Question.Weight = IIf(IsDBNull(.Item("Weight")) = True, 0, .Item("Weight"))
+                    objExam_Question.Weight = IIf(IsDBNull(.Item("Weight")) = True, 0, .Item("Weight"))
                     ' This goes through the StudentsAnswer setter. Text that is not XML throws and
                     ' aborts the whole load, while an empty value stays "".
-                    ObvavanExam_Question.StudentsAnswer = IIf(IsDBNull(.Item("StudentsAnswer")) = True, "", .Item("StudentsAnswer"))
-                    ObvavanExam_Question.AnswerScore = IIf(IsDBNull(.Item("AnswerScore")) = True, 0, .Item("AnswerScore"))
-                    ObvavanExam_Question.QuestionOrderNumber = IIf(IsDBNull(.Item("QuestionOrderNumber")) = True, 0, .Item("QuestionOrderNumber"))
+                    objExam_Question.StudentsAnswer = IIf(IsDBNull(.Item("StudentsAnswer")) = True, "", .Item("StudentsAnswer"))
+                    objExam_Question.AnswerScore = IIf(IsDBNull(.Item("AnswerScore")) = True, 0, .Item("AnswerScore"))
+                    objExam_Question.QuestionOrderNumber = IIf(IsDBNull(.Item("QuestionOrderNumber")) = True, 0, .Item("QuestionOrderNumber"))
 
                     ' Exam.Load runs once per row, which means one extra query per question.
                     ' Question and Answer are loaded only when the caller asks for them.
-                    ObvavanExam_Question.Exam.Load()
+                    objExam_Question.Exam.Load()
 
                     If (LoadQuestion) Then
-                        ObvavanExam_Question.Question.Load()
+                        objExam_Question.Question.Load()
                     End If
 
                     If (LoadAnswer) Then
-                        ObvavanExam_Question.Answer.Load()
+                        objExam_Question.Answer.Load()
                     End If
 
 
                     ' Items added before a failure remain in the collection, because the Catch
                     ' block removes nothing.
-                    Me.Add(ObvavanExam_Question)
-                    ObvavanExam_Question = Nothing
+                    Me.Add(objExam_Question)
+                    objExam_Question = Nothing
 
                 End While
             End With

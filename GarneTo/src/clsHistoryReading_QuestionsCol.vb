@@ -108,7 +108,7 @@ Public Class clsHistoryReading_QuestionsCol
     Dim cnnDB As OleDbConnection = Nothing
     Dim cmdDB As OleDbCommand = Nothing
     Dim drdDB As OleDbDataReader = Nothing
-    Dim agnt As clsHistoryReading_Question
+    Dim objReading_Question As clsHistoryReading_Question
     Try
       cnnDB = New OleDbConnection(clsGeneral.ConnectionString)
       cnnDB.Open()
@@ -116,12 +116,12 @@ Public Class clsHistoryReading_QuestionsCol
       drdDB = cmdDB.ExecuteReader
       While drdDB.Read
         If drdDB.HasRows Then
-          agnt = New clsHistoryReading_Question
-          agnt.idExam = CUInt(IIf(IsDBNull(drdDB("idExam")), 0, drdDB("idExam")))
-          agnt.idReading = CUInt(IIf(IsDBNull(drdDB("idReading")), 0, drdDB("idReading")))
-          agnt.idQuestion = CUInt(IIf(IsDBNull(drdDB("idQuestion")), 0, drdDB("idQuestion")))
-          Add(agnt)
-          agnt = Nothing
+          objReading_Question = New clsHistoryReading_Question
+          objReading_Question.idExam = CUInt(IIf(IsDBNull(drdDB("idExam")), 0, drdDB("idExam")))
+          objReading_Question.idReading = CUInt(IIf(IsDBNull(drdDB("idReading")), 0, drdDB("idReading")))
+          objReading_Question.idQuestion = CUInt(IIf(IsDBNull(drdDB("idQuestion")), 0, drdDB("idQuestion")))
+          Add(objReading_Question)
+          objReading_Question = Nothing
         End If
       End While
       drdDB.Close()
@@ -151,7 +151,7 @@ Public Class clsHistoryReading_QuestionsCol
     Dim cnnDB As OleDbConnection = Nothing
     Dim cmdDB As OleDbCommand = Nothing
     Dim drdDB As OleDbDataReader = Nothing
-    Dim agnt As clsHistoryReading_Question
+    Dim objReading_Question As clsHistoryReading_Question
     ' "1 = 1" lets every filter begin with AND, whichever ones are switched on. With idExam and
     ' idReading passed as True and values 5 and 2, the text ends " WHERE 1 = 1  AND [idExam] = 5
     ' AND [idReading] =  2".
@@ -173,13 +173,13 @@ Public Class clsHistoryReading_QuestionsCol
       drdDB = cmdDB.ExecuteReader
       While drdDB.Read
         If drdDB.HasRows Then
-          agnt = New clsHistoryReading_Question
-          agnt.idExam = CUInt(IIf(IsDBNull(drdDB("idExam")), 0, drdDB("idExam")))
-          agnt.idReading = CUInt(IIf(IsDBNull(drdDB("idReading")), 0, drdDB("idReading")))
-          agnt.idQuestion = CUInt(IIf(IsDBNull(drdDB("idQuestion")), 0, drdDB("idQuestion")))
-          Add(agnt)
+          objReading_Question = New clsHistoryReading_Question
+          objReading_Question.idExam = CUInt(IIf(IsDBNull(drdDB("idExam")), 0, drdDB("idExam")))
+          objReading_Question.idReading = CUInt(IIf(IsDBNull(drdDB("idReading")), 0, drdDB("idReading")))
+          objReading_Question.idQuestion = CUInt(IIf(IsDBNull(drdDB("idQuestion")), 0, drdDB("idQuestion")))
+          Add(objReading_Question)
           ' Only the local reference is cleared. The collection still holds the object just added.
-          agnt = Nothing
+          objReading_Question = Nothing
         End If
       End While
       drdDB.Close()

@@ -32,7 +32,7 @@ Public Class clsQuestionOrderForExam
         End Set
     End Property
 #End Region
-#Region " Contructor"
+#Region " Constructor"
     Public Sub New()
         wpQuestionsCol = New clsQuestionsCol
         wpSectionOrder = New System.Collections.Specialized.StringCollection
@@ -49,7 +49,6 @@ Public Class clsQuestionOrderForExam
     ''' Slots 1 to 14 hold the format type shown in that position; slot 0 is never read.
     ''' </summary>
     Dim aryRandomOrder(14) As Integer
-    Dim wpHtmlArray(8) As String
     Dim wpListQuestion As IEnumerable
     ''' <summary>
     ''' Errors from every step are swallowed here, and QuestionsCol is only replaced in the last
@@ -57,16 +56,13 @@ Public Class clsQuestionOrderForExam
     ''' </summary>
     Public Sub OrderQuestion()
         Try
-            Dim List As clsQuestionsCol
-            List = wpQuestionsCol
-
-            'Ordernar la Coleccion de Preguntas por el Formato de la Pregunta
-            wpListQuestion = From clsQuestion In List Order By clsQuestion.QuestionFormatType
+            'Ordenar la Coleccion de Preguntas por el Formato de la Pregunta
+            wpListQuestion = From Q In wpQuestionsCol Order By Q.QuestionFormatType
 
             'Preparar Array donde se Guardan los Indices donde empieza y donde termina cada Seccion por TIPO de Pregunta
             Call fillSeccionArray()
 
-            'Preparar Array con la Posicion Randomizada dyas Secciones de Preguntas
+            'Preparar Array con la Posicion Randomizada de las Secciones de Preguntas
             If wpSectionRandomOrder Then
                 Call fillSeccionRandomOrder()
             Else
@@ -122,32 +118,32 @@ Public Class clsQuestionOrderForExam
         End Try
 
     End Sub
-    'Preparar Array con la Posicion Randomizada dyas Secciones de Preguntas
+    'Preparar Array con la Posicion Randomizada de las Secciones de Preguntas
     Private Sub fillSeccionRandomOrder()
         Dim sectionRandom As Integer = 0
         Dim i As Integer = 0
-        Dim wpValidate As Boolean = True
+        Dim notPlaced As Boolean = True
         Try
             Randomize()
             For i = 1 To 14
-                Dim positionCero As Integer = 0
-                Dim intControlRandom As Integer = 0
+                Dim collisions As Integer = 0
+                Dim slot As Integer = 0
                 Do
                     ' Rnd() is in [0,1), so this spans 0.4 to just under 14.4 and rounds to 0 to
                     ' 14; for example, 0.5 gives 7.4, which becomes 7.
                     sectionRandom = (Rnd() + 0.1) * 14 - 1
-                    For intControlRandom = 1 To 14
+                    For slot = 1 To 14
                         ' Unfilled slots hold 0, so a draw of 0 always counts as taken.
-                        If sectionRandom = aryRandomOrder(intControlRandom) Then
-                            positionCero = positionCero + 1
+                        If sectionRandom = aryRandomOrder(slot) Then
+                            collisions = collisions + 1
                             Exit For
                         End If
                     Next
-                Loop While positionCero > 0 And positionCero < 14
+                Loop While collisions > 0 And collisions < 14
 
                 ' After 14 colliding draws, the smallest type from 1 to 14 not yet placed is used
                 ' instead.
-                If positionCero = 0 Then
+                If collisions = 0 Then
                     aryRandomOrder(i) = sectionRandom
                 Else
                     Dim number As Integer = 0
@@ -155,15 +151,15 @@ Public Class clsQuestionOrderForExam
                     For number = 1 To 14
                         For numberLoop = 1 To 14
                             If number = aryRandomOrder(numberLoop) Then
-                                wpValidate = False
+                                notPlaced = False
                                 Exit For
                             End If
                         Next
-                        If wpValidate = True Then
+                        If notPlaced = True Then
                             aryRandomOrder(i) = number
                             Exit For
                         End If
-                        wpValidate = True
+                        notPlaced = True
                     Next
                 End If
             Next
@@ -201,12 +197,7 @@ Public Class clsQuestionOrderForExam
         Dim FirstIndexSection As Integer = 0
         Dim LastIndexSection As Integer = 0
         Dim QuestionIndex As Integer = 0
-        Dim Limit As Integer = 0
-        Dim Question As New clsQuestion
-        Dim Q As clsQuestion
-        For Each Q In wpListQuestion
-            Limit = Limit + 1
-        Next
+        Dim Question As clsQuestion
         'ordenando los Question x Orden de Seccion
         Try
             For SectionIndex = 1 To 14
@@ -224,7 +215,6 @@ Public Class clsQuestionOrderForExam
                     Next
                 End If
             Next
-            wpQuestionsCol = New clsQuestionsCol
             wpQuestionsCol = colQuestion
         Catch ex As Exception
             Throw New Exception("Error: Al asignar el Orden de las Secciones . ")

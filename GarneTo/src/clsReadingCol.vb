@@ -358,25 +358,25 @@ Public Class clsReadingCol
         ' The clause is built as "Q.[idQuestion] In (3, 7)". The outer query then returns each
         ' matching passage once, even when it is linked to several listed questions. OutOfUse is
         ' selected but not filtered, so passages that are out of use are included.
-        Dim CadenaLike As String = " Q.[idQuestion] In ("
-        Dim CadenaNextVar As String
+        Dim CadenaIn As String = " Q.[idQuestion] In ("
+        Dim idQuestion As String
         ReadingNext = Nothing
         str = ""
         Try
-            For Each CadenaNextVar In prmidsQuestions
+            For Each idQuestion In prmidsQuestions
                 ' Each element passes through a String loop variable and then CLng, so only digits
                 ' and a sign reach the SQL text. An element that is not numeric throws here, and
                 ' the Catch wraps the error.
-                CadenaLike = CadenaLike & CLng(CadenaNextVar).ToString() & ", "
+                CadenaIn = CadenaIn & CLng(idQuestion).ToString() & ", "
             Next
             ' Trim drops the trailing space and Remove drops the last character, which is the
             ' final comma. For ids 3 and 7, " Q.[idQuestion] In (3, 7, " becomes "Q.[idQuestion]
             ' In (3, 7".
-            CadenaLike = Microsoft.VisualBasic.Trim(CadenaLike).Remove(Microsoft.VisualBasic.Len(Microsoft.VisualBasic.Trim(CadenaLike)) - 1)
-            CadenaLike = CadenaLike & ")"
+            CadenaIn = Microsoft.VisualBasic.Trim(CadenaIn).Remove(Microsoft.VisualBasic.Len(Microsoft.VisualBasic.Trim(CadenaIn)) - 1)
+            CadenaIn = CadenaIn & ")"
             str = wpSelectByQuestionList
             ' wpSelectByQuestionList has a single {0}, which takes the whole In clause.
-            str = string.Format(str, CadenaLike)
+            str = string.Format(str, CadenaIn)
             wklDbConnection = New OleDb.OleDbConnection(clsGeneral.ConnectionString)
             wklDbCommand = New OleDb.OleDbCommand(str, wklDbConnection)
             wklDbCommand.CommandType = CommandType.Text

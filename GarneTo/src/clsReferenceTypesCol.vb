@@ -1,4 +1,3 @@
-Imports System.Data.SqlClient
 Imports System.Data.OleDb
 
 ''' <summary>

@@ -386,7 +386,7 @@ Public Class clsReferencesCol
         Dim loReferences As OleDbDataReader = Nothing
 
         ' Define fixed elements
-        Dim prmExtendCondition As String = " 1 = 1 "
+        Dim wvCondiciones As String = " 1 = 1 "
         Dim wvSQLText As String = ""
         Dim wloElement As clsReference = Nothing
         Dim wloParameters As New List(Of Object)
@@ -396,15 +396,15 @@ Public Class clsReferencesCol
             If prmIdReference Then
                 ' Numeric ids are UInt32, so they are placed straight into the SQL text. Text
                 ' fields go through "?" parameters instead.
-                prmExtendCondition &= _
+                wvCondiciones &= _
                   " AND R.[idReference] = " & wpIdReference
             End If
             If prmIdReferenceType Then
-                prmExtendCondition &= _
+                wvCondiciones &= _
                   " AND R.[idReferenceType] = " & wpIdReferenceType
             End If
             If prmReferenceTitle Then
-                prmExtendCondition &= _
+                wvCondiciones &= _
                   " AND R.[ReferenceTitle] = ?"
                 ' OLE DB placeholders are positional, so values must be added to wloParameters in
                 ' the same order as their "?" appear in the condition. Moving one of these blocks
@@ -412,41 +412,41 @@ Public Class clsReferencesCol
                 wloParameters.Add(wpReferenceTitle)
             End If
             If prmAuthor Then
-                prmExtendCondition &= _
+                wvCondiciones &= _
                    " AND R.[Author] = ?"
                 wloParameters.Add(wpAuthor)
             End If
             If prmPublisher Then
-                prmExtendCondition &= _
+                wvCondiciones &= _
                    " AND R.[Publisher] = ?"
                 wloParameters.Add(wpPublisher)
             End If
             If prmPublisherDate Then
-                prmExtendCondition &= _
+                wvCondiciones &= _
                    " AND R.[PublisherDate] = ?"
                 wloParameters.Add(wpPublisherDate)
             End If
             If prmComment Then
-                prmExtendCondition &= _
+                wvCondiciones &= _
                    " AND R.[Comment] = ?"
                 wloParameters.Add(wpComment)
             End If
             If prmidSubject Then
-                prmExtendCondition &= _
+                wvCondiciones &= _
                   " AND S.[idSubject] = " & wpIdSubject
             End If
             If prmidTheme Then
-                prmExtendCondition &= _
+                wvCondiciones &= _
                   " AND T.[idTheme] = " & wpIdTheme
             End If
             If prmidSubTheme Then
-                prmExtendCondition &= _
+                wvCondiciones &= _
                   " AND ST.[idSubTheme] = " & wpidSubTheme
             End If
             If prmOutOfUse Then
                 ' A Boolean joined to a string turns into the text "True" or "False" inside the
                 ' SQL.
-                prmExtendCondition &= _
+                wvCondiciones &= _
                    " AND R.[OutOfUse] = " & wpOutOfUse
             End If
 
@@ -456,7 +456,7 @@ Public Class clsReferencesCol
             ' subtheme.
             wvSQLText = wpSelectByQry
             ' String.Format puts the condition into the {0} slot after WHERE.
-            wvSQLText = String.Format(wvSQLText, prmExtendCondition)
+            wvSQLText = String.Format(wvSQLText, wvCondiciones)
 
             ' Open connection
             wloConnection = New OleDbConnection(clsGeneral.ConnectionString())
@@ -568,7 +568,7 @@ Public Class clsReferencesCol
         Dim loResult As OleDbDataReader = Nothing
 
         ' Define fixed elements
-        Dim prmExtendCondition As String = " Q.[idQuestion] In ("
+        Dim wvCondiciones As String = " Q.[idQuestion] In ("
 
         Dim loElement As clsReference = Nothing
         Dim wvSQLText As String = ""
@@ -579,19 +579,19 @@ Public Class clsReferencesCol
             For Each liElementId As String In prmidsQuestions
                 ' CLng makes sure only a number reaches the SQL text. A non-numeric entry throws
                 ' here, and the Catch block wraps the exception.
-                prmExtendCondition &= CLng(liElementId).ToString() & ", "
+                wvCondiciones &= CLng(liElementId).ToString() & ", "
             Next
 
             ' Trim drops the trailing space, so Remove cuts the trailing comma. For example, ids
             ' "3" and "7" build " Q.[idQuestion] In (3, 7, ", which becomes "Q.[idQuestion] In (3,
             ' 7" and, after the next line, "Q.[idQuestion] In (3, 7)".
-            prmExtendCondition = Trim(prmExtendCondition).Remove(Len(Trim(prmExtendCondition)) - 1)
+            wvCondiciones = Trim(wvCondiciones).Remove(Len(Trim(wvCondiciones)) - 1)
 
-            prmExtendCondition &= ")"
+            wvCondiciones &= ")"
 
             ' The whole IN list fills the single {0} slot of wpSelectByQuestionList.
             wvSQLText = wpSelectByQuestionList
-            wvSQLText = String.Format(wvSQLText, prmExtendCondition)
+            wvSQLText = String.Format(wvSQLText, wvCondiciones)
 
             ' Open connection
             wloConnection = New OleDbConnection(clsGeneral.ConnectionString())

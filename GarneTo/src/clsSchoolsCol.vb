@@ -358,11 +358,11 @@ Public Class clsSchoolsCol
                       Optional ByVal Email As Boolean = False,
                       Optional ByVal WebSite As Boolean = False)
 
-        Dim viewid As String = ""
+        Dim selectQuery As String = ""
         Dim where As String = ""
 
         If idInstructor Then
-            viewid = wpSelectBy2
+            selectQuery = wpSelectBy2
             ' wpidInstructor is used only in this branch and is 0 unless the property was set
             ' before the call.
             where = where & " AND InS.[idInstructor] = " & wpidInstructor
@@ -380,7 +380,7 @@ Public Class clsSchoolsCol
             If Email Then where = where & " AND S.[Email] = '" & wpEmail.Replace("'", "''") & "'"
             If WebSite Then where = where & " AND S.[WebSite] = '" & wpWebSite.Replace("'", "''") & "'"
         Else
-            viewid = wpSelectBy1
+            selectQuery = wpSelectBy1
             If SchoolName Then where = where & " AND [SchoolName] LIKE '" & wpSchoolName.Replace("'", "''") & "'"
             If Address Then where = where & " AND [Address] LIKE '" & wpAddress.Replace("'", "''") & "'"
             If Address2 Then where = where & " AND [Address2] LIKE '" & wpAddress2.Replace("'", "''") & "'"
@@ -396,13 +396,13 @@ Public Class clsSchoolsCol
 
         ' Braces in the filter values are harmless here because the values are passed as the
         ' argument, not as part of the format string.
-        viewid = String.Format(viewid, where)
+        selectQuery = String.Format(selectQuery, where)
 
 
 
         Dim LoadCmd As OleDbCommand
         Dim LoadCn As New OleDbConnection(ConnectionString)
-        LoadCmd = New OleDbCommand(viewid, LoadCn)
+        LoadCmd = New OleDbCommand(selectQuery, LoadCn)
         LoadCmd.CommandType = CommandType.Text
 
 

@@ -328,8 +328,8 @@ Public Class clsSlidersControl
     ''' Only levels 1 to 4 are counted. A question with any other ComplexityLevel is skipped here
     ''' but still counts in HasQuestions.
     ''' </summary>
-    Private Sub LevelSelection(ByVal wpQuestions As clsQuestionsCol)
-        For Each item As clsQuestion In wpQuestions
+    Private Sub LevelSelection(ByVal prmQuestions As clsQuestionsCol)
+        For Each item As clsQuestion In prmQuestions
             Select Case item.ComplexityLevel
                 Case 1
                     wpNumBasicQuestions = wpNumBasicQuestions + 1
@@ -429,8 +429,8 @@ Public Class clsSlidersControl
     End Function
     Private Sub fillNeedQuestions(ByVal HowFill As String)
         Dim Residue As Integer = 0
-        Dim Developer As Integer = 0
-        Dim TheDeveloper As Integer = 0
+        Dim Steps As Integer = 0
+        Dim Placed As Integer = 0
         Dim PreviousResidue As Integer = 0
         Try
             Select Case HowFill
@@ -473,39 +473,39 @@ Public Class clsSlidersControl
                     ' plenty elsewhere, Residue 4 becomes +2 intermediate, +1 advanced and +1
                     ' complex in one round.
                     While Residue > 0
-                        Developer = 0 'Verificador si el ciclo no creció.
+                        Steps = 0 'Verificador si el ciclo no creció.
                         PreviousResidue = Residue
-                        While (wpNeedBasicQuestions < wpNumBasicQuestions And TheDeveloper < Residue And Developer < 3)
+                        While (wpNeedBasicQuestions < wpNumBasicQuestions And Placed < Residue And Steps < 3)
                             wpNeedBasicQuestions = wpNeedBasicQuestions + 1
-                            TheDeveloper = TheDeveloper + 1
-                            Developer = Developer + 1
+                            Placed = Placed + 1
+                            Steps = Steps + 1
                         End While
-                        Residue = Residue - TheDeveloper
-                        Developer = 0
-                        TheDeveloper = 0
-                        While (wpNeedIntermediateQuestions < wpNumIntermediateQuestions And TheDeveloper < Residue And Developer < 2)
+                        Residue = Residue - Placed
+                        Steps = 0
+                        Placed = 0
+                        While (wpNeedIntermediateQuestions < wpNumIntermediateQuestions And Placed < Residue And Steps < 2)
                             wpNeedIntermediateQuestions = wpNeedIntermediateQuestions + 1
-                            TheDeveloper = TheDeveloper + 1
-                            Developer = Developer + 1
+                            Placed = Placed + 1
+                            Steps = Steps + 1
                         End While
-                        Residue = Residue - TheDeveloper
-                        Developer = 0
-                        TheDeveloper = 0
-                        While (wpNeedAdvancedQuestions < wpNumAdvancedQuestions And TheDeveloper < Residue And Developer < 1)
+                        Residue = Residue - Placed
+                        Steps = 0
+                        Placed = 0
+                        While (wpNeedAdvancedQuestions < wpNumAdvancedQuestions And Placed < Residue And Steps < 1)
                             wpNeedAdvancedQuestions = wpNeedAdvancedQuestions + 1
-                            TheDeveloper = TheDeveloper + 1
-                            Developer = Developer + 1
+                            Placed = Placed + 1
+                            Steps = Steps + 1
                         End While
-                        Residue = Residue - TheDeveloper
-                        Developer = 0
-                        TheDeveloper = 0
-                        While (wpNeedComplexQuestions < wpNumComplexQuestions And TheDeveloper < Residue And Developer < 1)
+                        Residue = Residue - Placed
+                        Steps = 0
+                        Placed = 0
+                        While (wpNeedComplexQuestions < wpNumComplexQuestions And Placed < Residue And Steps < 1)
                             wpNeedComplexQuestions = wpNeedComplexQuestions + 1
-                            TheDeveloper = TheDeveloper + 1
-                            Developer = Developer + 1
+                            Placed = Placed + 1
+                            Steps = Steps + 1
                         End While
-                        Residue = Residue - TheDeveloper
-                        TheDeveloper = 0
+                        Residue = Residue - Placed
+                        Placed = 0
                         ' A round that places nothing means every level is full. Any leftover
                         ' Residue is dropped, so the needs can then total less than
                         ' CountQuestions.
@@ -604,7 +604,6 @@ Public Class clsSlidersControl
     ''' values.
     ''' </summary>
     Public Sub gameSlidersControls(ByVal whatControl As String, ByRef prmLanguage As UInt32)
-        Dim Developer As Integer = 0
         Dim SliderDif As Integer = 0
         Try
             ' This is positive when the sliders sum to under 100 and negative when over. For
@@ -687,48 +686,48 @@ Public Class clsSlidersControl
     ''' </summary>
     Private Sub balancer()
         Dim Residue As Integer = 0
-        Dim Ritual As Integer = 0
-        Dim Verifier As Integer = 0
+        Dim Moved As Integer = 0
+        Dim TotalNeed As Integer = 0
         Try
-            Verifier = wpNeedBasicQuestions + wpNeedIntermediateQuestions + wpNeedAdvancedQuestions + wpNeedComplexQuestions
-            If Verifier = wpCountQuestions Then
+            TotalNeed = wpNeedBasicQuestions + wpNeedIntermediateQuestions + wpNeedAdvancedQuestions + wpNeedComplexQuestions
+            If TotalNeed = wpCountQuestions Then
                 Exit Sub
             End If
             'Cuando tiene menos de las que se necesita
-            If Verifier < wpCountQuestions Then
-                Residue = wpCountQuestions - Verifier
-                Ritual = 0
+            If TotalNeed < wpCountQuestions Then
+                Residue = wpCountQuestions - TotalNeed
+                Moved = 0
                 ' When short, the extra question goes to the first level, from basic to complex,
                 ' that has at least one question more than it already needs.
-                If (wpNeedBasicQuestions + 1 < wpNumBasicQuestions Or wpNeedBasicQuestions + 1 = wpNumBasicQuestions) And Ritual < Residue Then
-                    Ritual = Ritual + 1
+                If (wpNeedBasicQuestions + 1 < wpNumBasicQuestions Or wpNeedBasicQuestions + 1 = wpNumBasicQuestions) And Moved < Residue Then
+                    Moved = Moved + 1
                     wpNeedBasicQuestions = wpNeedBasicQuestions + 1
                 Else
-                    Residue = Residue - Ritual
-                    Ritual = 0
+                    Residue = Residue - Moved
+                    Moved = 0
                     If Residue = 0 Then
                         Exit Sub
                     End If
-                    If (wpNeedIntermediateQuestions + 1 < wpNumIntermediateQuestions Or wpNeedIntermediateQuestions + 1 = wpNumIntermediateQuestions) And Ritual < Residue Then
-                        Ritual = Ritual + 1
+                    If (wpNeedIntermediateQuestions + 1 < wpNumIntermediateQuestions Or wpNeedIntermediateQuestions + 1 = wpNumIntermediateQuestions) And Moved < Residue Then
+                        Moved = Moved + 1
                         wpNeedIntermediateQuestions = wpNeedIntermediateQuestions + 1
                     Else
-                        Residue = Residue - Ritual
-                        Ritual = 0
+                        Residue = Residue - Moved
+                        Moved = 0
                         If Residue = 0 Then
                             Exit Sub
                         End If
-                        If (wpNeedAdvancedQuestions + 1 < wpNumAdvancedQuestions Or wpNeedAdvancedQuestions + 1 = wpNumAdvancedQuestions) And Ritual < Residue Then
-                            Ritual = Ritual + 1
+                        If (wpNeedAdvancedQuestions + 1 < wpNumAdvancedQuestions Or wpNeedAdvancedQuestions + 1 = wpNumAdvancedQuestions) And Moved < Residue Then
+                            Moved = Moved + 1
                             wpNeedAdvancedQuestions = wpNeedAdvancedQuestions + 1
                         Else
-                            Residue = Residue - Ritual
-                            Ritual = 0
+                            Residue = Residue - Moved
+                            Moved = 0
                             If Residue = 0 Then
                                 Exit Sub
                             End If
-                            If (wpNeedComplexQuestions + 1 < wpNumComplexQuestions Or wpNeedComplexQuestions + 1 = wpNumComplexQuestions) And Ritual < Residue Then
-                                Ritual = Ritual + 1
+                            If (wpNeedComplexQuestions + 1 < wpNumComplexQuestions Or wpNeedComplexQuestions + 1 = wpNumComplexQuestions) And Moved < Residue Then
+                                Moved = Moved + 1
                                 wpNeedComplexQuestions = wpNeedComplexQuestions + 1
                             Else
                                 ' No level has room for another question, so the shortfall cannot
@@ -740,38 +739,38 @@ Public Class clsSlidersControl
                 End If
             Else
                 'Cuando tiene más de las que se necesita
-                Residue = Verifier - wpCountQuestions
+                Residue = TotalNeed - wpCountQuestions
                 ' When over, one question is taken from the first level, from basic to complex,
                 ' whose need is at least 1.
-                If (wpNeedBasicQuestions - 1 > 0 Or wpNeedBasicQuestions - 1 = 0) And Ritual < Residue Then
-                    Ritual = Ritual + 1
+                If (wpNeedBasicQuestions - 1 > 0 Or wpNeedBasicQuestions - 1 = 0) And Moved < Residue Then
+                    Moved = Moved + 1
                     wpNeedBasicQuestions = wpNeedBasicQuestions - 1
                 Else
-                    Residue = Residue - Ritual
-                    Ritual = 0
+                    Residue = Residue - Moved
+                    Moved = 0
                     If Residue = 0 Then
                         Exit Sub
                     End If
-                    If (wpNeedIntermediateQuestions - 1 > 0 Or wpNeedIntermediateQuestions - 1 = 0) And Ritual < Residue Then
-                        Ritual = Ritual + 1
+                    If (wpNeedIntermediateQuestions - 1 > 0 Or wpNeedIntermediateQuestions - 1 = 0) And Moved < Residue Then
+                        Moved = Moved + 1
                         wpNeedIntermediateQuestions = wpNeedIntermediateQuestions - 1
                     Else
-                        Residue = Residue - Ritual
-                        Ritual = 0
+                        Residue = Residue - Moved
+                        Moved = 0
                         If Residue = 0 Then
                             Exit Sub
                         End If
-                        If (wpNeedAdvancedQuestions - 1 > 0 Or wpNeedAdvancedQuestions - 1 = 0) And Ritual < Residue Then
-                            Ritual = Ritual + 1
+                        If (wpNeedAdvancedQuestions - 1 > 0 Or wpNeedAdvancedQuestions - 1 = 0) And Moved < Residue Then
+                            Moved = Moved + 1
                             wpNeedAdvancedQuestions = wpNeedAdvancedQuestions - 1
                         Else
-                            Residue = Residue - Ritual
-                            Ritual = 0
+                            Residue = Residue - Moved
+                            Moved = 0
                             If Residue = 0 Then
                                 Exit Sub
                             End If
-                            If (wpNeedComplexQuestions - 1 > 0 Or wpNeedComplexQuestions - 1 = 0) And Ritual < Residue Then
-                                Ritual = Ritual + 1
+                            If (wpNeedComplexQuestions - 1 > 0 Or wpNeedComplexQuestions - 1 = 0) And Moved < Residue Then
+                                Moved = Moved + 1
                                 wpNeedComplexQuestions = wpNeedComplexQuestions - 1
                             Else
                                 wpResults = 2

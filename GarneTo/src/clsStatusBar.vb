@@ -400,10 +400,10 @@ Public Class clsStatusBar
 
     ''' <summary>
     ''' Splits the given questions by ComplexityLevel into the four counters of the scope named by
-    ''' wpLoadSeccion. 1 is basic, 2 intermediate, 3 advanced and 4 complex.
+    ''' prmLoadSeccion. 1 is basic, 2 intermediate, 3 advanced and 4 complex.
     ''' </summary>
-    Private Sub LevelSelection(ByVal wpQuestions As clsQuestionsCol, ByVal wpLoadSeccion As String)
-        Select Case wpLoadSeccion
+    Private Sub LevelSelection(ByVal prmQuestions As clsQuestionsCol, ByVal prmLoadSeccion As String)
+        Select Case prmLoadSeccion
             Case "Subject"
                 wpBasicQuestions_Subject = 0 : wpIntermediateQuestions_Subject = 0 : wpAdvancedQuestions_Subject = 0 : wpComplexQuestions_Subject = 0
             Case "Theme"
@@ -413,10 +413,10 @@ Public Class clsStatusBar
             Case "Reference"
                 wpBasicQuestions_Reference = 0 : wpIntermediateQuestions_Reference = 0 : wpAdvancedQuestions_Reference = 0 : wpComplexQuestions_Reference = 0
         End Select
-        For Each wlQuestion As clsQuestion In wpQuestions
-            ' wpLoadSeccion must be exactly "Subject", "Theme", "Subtheme" or "Reference". Any
+        For Each wlQuestion As clsQuestion In prmQuestions
+            ' prmLoadSeccion must be exactly "Subject", "Theme", "Subtheme" or "Reference". Any
             ' other value matches no case, and nothing is counted.
-            Select Case wpLoadSeccion
+            Select Case prmLoadSeccion
                 Case "Subject"
                     ' There is no Case Else, so any other level is skipped. The four level
                     ' counters can therefore add up to less than the total for the scope.

@@ -122,46 +122,46 @@ Public Class clsSubjectsCol
     ''' </summary>
     Public Sub Load()
 
-        Dim prmConnection As OleDb.OleDbConnection = New OleDb.OleDbConnection(ConnectionString)
+        Dim objConnection As OleDb.OleDbConnection = New OleDb.OleDbConnection(ConnectionString)
 
-        Dim prmCommand As OleDb.OleDbCommand = New OleDb.OleDbCommand(wpSelectQry, prmConnection)
+        Dim objCommand As OleDb.OleDbCommand = New OleDb.OleDbCommand(wpSelectQry, objConnection)
 
-        prmCommand.CommandType = CommandType.Text
+        objCommand.CommandType = CommandType.Text
 
-        Dim prmDataReader As OleDb.OleDbDataReader
+        Dim objDataReader As OleDb.OleDbDataReader
 
 
         Try
 
-            prmConnection.Open()
+            objConnection.Open()
 
-            prmDataReader = prmCommand.ExecuteReader
+            objDataReader = objCommand.ExecuteReader
 
 
-            While prmDataReader.Read()
+            While objDataReader.Read()
 
                 Dim objsubject As clsSubject = New clsSubject
                 With objsubject
                     ' Unlike the other loaders, this has no DBNull check. A null idSubject makes
                     ' the conversion throw, and a negative one overflows UInteger.
-                    .Id = CType(prmDataReader("idSubject"), UInteger)
+                    .Id = CType(objDataReader("idSubject"), UInteger)
                     ' IIf evaluates both branches. That is harmless here because reading a DBNull
                     ' column returns DBNull.Value rather than throwing. Null proportions and
                     ' weights become 0, and null wait times become 1.
-                    .SubjectName = IIf(IsDBNull(prmDataReader("SubjectName")), "", prmDataReader("SubjectName"))
-                    .ProportionBasicQuestions = IIf(IsDBNull(prmDataReader("ProportionBasicQuestions")), 0, prmDataReader("ProportionBasicQuestions"))
-                    .WeightBasicQuestion = IIf(IsDBNull(prmDataReader("WeightBasicQuestion")), 0, prmDataReader("WeightBasicQuestion"))
-                    .WaitTimeBasicQuestion = IIf(IsDBNull(prmDataReader("WaitTimeBasicQuestion")), 1, prmDataReader("WaitTimeBasicQuestion"))
-                    .ProportionIntermediateQuestions = IIf(IsDBNull(prmDataReader("ProportionIntermediateQuestions")), 0, prmDataReader("ProportionIntermediateQuestions"))
-                    .WeightIntermediateQuestion = IIf(IsDBNull(prmDataReader("WeightIntermediateQuestion")), 0, prmDataReader("WeightIntermediateQuestion"))
-                    .WaitTimeIntermediateQuestion = IIf(IsDBNull(prmDataReader("WaitTimeIntermediateQuestion")), 1, prmDataReader("WaitTimeIntermediateQuestion"))
-                    .ProportionAdvancedQuestions = IIf(IsDBNull(prmDataReader("ProportionAdvancedQuestions")), 0, prmDataReader("ProportionAdvancedQuestions"))
-                    .WeightAdvancedQuestion = IIf(IsDBNull(prmDataReader("WeightAdvancedQuestion")), 0, prmDataReader("WeightAdvancedQuestion"))
-                    .WaitTimeAdvancedQuestion = IIf(IsDBNull(prmDataReader("WaitTimeAdvancedQuestion")), 1, prmDataReader("WaitTimeAdvancedQuestion"))
-                    .ProportionComplexQuestions = IIf(IsDBNull(prmDataReader("ProportionComplexQuestions")), 0, prmDataReader("ProportionComplexQuestions"))
-                    .WeightComplexQuestion = IIf(IsDBNull(prmDataReader("WeightComplexQuestion")), 0, prmDataReader("WeightComplexQuestion"))
-                    .WaitTimeComplexQuestion = IIf(IsDBNull(prmDataReader("WaitTimeComplexQuestion")), 1, prmDataReader("WaitTimeComplexQuestion"))
-                    .OutOfUse = IIf(IsDBNull(prmDataReader("OutOfUse")), False, prmDataReader("OutOfUse"))
+                    .SubjectName = IIf(IsDBNull(objDataReader("SubjectName")), "", objDataReader("SubjectName"))
+                    .ProportionBasicQuestions = IIf(IsDBNull(objDataReader("ProportionBasicQuestions")), 0, objDataReader("ProportionBasicQuestions"))
+                    .WeightBasicQuestion = IIf(IsDBNull(objDataReader("WeightBasicQuestion")), 0, objDataReader("WeightBasicQuestion"))
+                    .WaitTimeBasicQuestion = IIf(IsDBNull(objDataReader("WaitTimeBasicQuestion")), 1, objDataReader("WaitTimeBasicQuestion"))
+                    .ProportionIntermediateQuestions = IIf(IsDBNull(objDataReader("ProportionIntermediateQuestions")), 0, objDataReader("ProportionIntermediateQuestions"))
+                    .WeightIntermediateQuestion = IIf(IsDBNull(objDataReader("WeightIntermediateQuestion")), 0, objDataReader("WeightIntermediateQuestion"))
+                    .WaitTimeIntermediateQuestion = IIf(IsDBNull(objDataReader("WaitTimeIntermediateQuestion")), 1, objDataReader("WaitTimeIntermediateQuestion"))
+                    .ProportionAdvancedQuestions = IIf(IsDBNull(objDataReader("ProportionAdvancedQuestions")), 0, objDataReader("ProportionAdvancedQuestions"))
+                    .WeightAdvancedQuestion = IIf(IsDBNull(objDataReader("WeightAdvancedQuestion")), 0, objDataReader("WeightAdvancedQuestion"))
+                    .WaitTimeAdvancedQuestion = IIf(IsDBNull(objDataReader("WaitTimeAdvancedQuestion")), 1, objDataReader("WaitTimeAdvancedQuestion"))
+                    .ProportionComplexQuestions = IIf(IsDBNull(objDataReader("ProportionComplexQuestions")), 0, objDataReader("ProportionComplexQuestions"))
+                    .WeightComplexQuestion = IIf(IsDBNull(objDataReader("WeightComplexQuestion")), 0, objDataReader("WeightComplexQuestion"))
+                    .WaitTimeComplexQuestion = IIf(IsDBNull(objDataReader("WaitTimeComplexQuestion")), 1, objDataReader("WaitTimeComplexQuestion"))
+                    .OutOfUse = IIf(IsDBNull(objDataReader("OutOfUse")), False, objDataReader("OutOfUse"))
 
                     ' Add runs OnInsert/OnValidate, so the type check happens for every row.
                     Me.Add(objsubject)
@@ -171,21 +171,21 @@ Public Class clsSubjectsCol
 
             End While
 
-            prmDataReader = Nothing
+            objDataReader = Nothing
 
-            prmCommand.Dispose()
+            objCommand.Dispose()
 
-            prmConnection.Close()
-            prmConnection.Dispose()
-            prmConnection = Nothing
+            objConnection.Close()
+            objConnection.Dispose()
+            objConnection = Nothing
 
         Catch ex As Exception
 
-            prmCommand.Dispose()
+            objCommand.Dispose()
 
-            If prmConnection.State = ConnectionState.Open Then prmConnection.Close()
-            prmConnection.Dispose()
-            prmConnection = Nothing
+            If objConnection.State = ConnectionState.Open Then objConnection.Close()
+            objConnection.Dispose()
+            objConnection = Nothing
 
             ' The original exception is kept as InnerException. The message is prefixed with the
             ' method name.
@@ -251,17 +251,17 @@ Public Class clsSubjectsCol
         ' An empty list loads nothing, since an empty In list is not valid SQL.
         If prmidsQuestion.Count = 0 Then Exit Sub
 
-        Dim prmConnection As OleDb.OleDbConnection = Nothing
+        Dim objConnection As OleDb.OleDbConnection = Nothing
 
-        Dim prmCommand As OleDb.OleDbCommand = Nothing
+        Dim objCommand As OleDb.OleDbCommand = Nothing
 
-        Dim prmDataReader As OleDb.OleDbDataReader = Nothing
+        Dim objDataReader As OleDb.OleDbDataReader = Nothing
 
-        Dim prmWhere As String = " Q.[idQuestion] In ("
+        Dim strWhere As String = " Q.[idQuestion] In ("
 
         Dim objsubject As clsSubject = Nothing
 
-        Dim prmHQL As String = ""
+        Dim strSQL As String = ""
         Try
 
             For Each prmId As String In prmidsQuestion
@@ -269,53 +269,53 @@ Public Class clsSubjectsCol
                 ' Each entry is converted to Long before it is written into the SQL text, so only
                 ' digits reach the IN list. A non-numeric entry throws here before any connection
                 ' is opened.
-                prmWhere += CLng(prmId).ToString() & ", "
+                strWhere += CLng(prmId).ToString() & ", "
 
             Next
 
             ' Worked example: for ids 5 and 7 the text is " Q.[idQuestion] In (5, 7, ", trimming
             ' gives "Q.[idQuestion] In (5, 7," and dropping the last character removes the
             ' trailing comma, so the next line yields "Q.[idQuestion] In (5, 7)".
-            prmWhere = Trim(prmWhere).Remove(Len(Trim(prmWhere)) - 1)
+            strWhere = Trim(strWhere).Remove(Len(Trim(strWhere)) - 1)
 
-            prmWhere += ")"
+            strWhere += ")"
 
-            prmHQL = wpSelectByListOfQuestions
+            strSQL = wpSelectByListOfQuestions
 
-            prmHQL = String.Format(prmHQL, prmWhere)
+            strSQL = String.Format(strSQL, strWhere)
 
 
-            prmConnection = New OleDb.OleDbConnection(ConnectionString)
+            objConnection = New OleDb.OleDbConnection(ConnectionString)
 
-            prmCommand = New OleDb.OleDbCommand(prmHQL, prmConnection)
+            objCommand = New OleDb.OleDbCommand(strSQL, objConnection)
 
-            prmCommand.CommandType = CommandType.Text
+            objCommand.CommandType = CommandType.Text
 
-            prmConnection.Open()
+            objConnection.Open()
 
-            prmDataReader = prmCommand.ExecuteReader
+            objDataReader = objCommand.ExecuteReader
 
-            While prmDataReader.Read()
+            While objDataReader.Read()
 
                 objsubject = New clsSubject
                 With objsubject
 
                     ' A null idSubject becomes 0, which cannot be told apart from a real id 0.
-                    .Id = CType(IIf(IsDBNull(prmDataReader("idSubject")), 0, prmDataReader("idSubject")), UInteger)
-                    .SubjectName = IIf(IsDBNull(prmDataReader("SubjectName")), "", prmDataReader("SubjectName"))
-                    .ProportionBasicQuestions = IIf(IsDBNull(prmDataReader("ProportionBasicQuestions")), 0, prmDataReader("ProportionBasicQuestions"))
-                    .WeightBasicQuestion = IIf(IsDBNull(prmDataReader("WeightBasicQuestion")), 0, prmDataReader("WeightBasicQuestion"))
-                    .WaitTimeBasicQuestion = IIf(IsDBNull(prmDataReader("WaitTimeBasicQuestion")), 1, prmDataReader("WaitTimeBasicQuestion"))
-                    .ProportionIntermediateQuestions = IIf(IsDBNull(prmDataReader("ProportionIntermediateQuestions")), 0, prmDataReader("ProportionIntermediateQuestions"))
-                    .WeightIntermediateQuestion = IIf(IsDBNull(prmDataReader("WeightIntermediateQuestion")), 0, prmDataReader("WeightIntermediateQuestion"))
-                    .WaitTimeIntermediateQuestion = IIf(IsDBNull(prmDataReader("WaitTimeIntermediateQuestion")), 1, prmDataReader("WaitTimeIntermediateQuestion"))
-                    .ProportionAdvancedQuestions = IIf(IsDBNull(prmDataReader("ProportionAdvancedQuestions")), 0, prmDataReader("ProportionAdvancedQuestions"))
-                    .WeightAdvancedQuestion = IIf(IsDBNull(prmDataReader("WeightAdvancedQuestion")), 0, prmDataReader("WeightAdvancedQuestion"))
-                    .WaitTimeAdvancedQuestion = IIf(IsDBNull(prmDataReader("WaitTimeAdvancedQuestion")), 1, prmDataReader("WaitTimeAdvancedQuestion"))
-                    .ProportionComplexQuestions = IIf(IsDBNull(prmDataReader("ProportionComplexQuestions")), 0, prmDataReader("ProportionComplexQuestions"))
-                    .WeightComplexQuestion = IIf(IsDBNull(prmDataReader("WeightComplexQuestion")), 0, prmDataReader("WeightComplexQuestion"))
-                    .WaitTimeComplexQuestion = IIf(IsDBNull(prmDataReader("WaitTimeComplexQuestion")), 1, prmDataReader("WaitTimeComplexQuestion"))
-                    .OutOfUse = IIf(IsDBNull(prmDataReader("OutOfUse")), False, prmDataReader("OutOfUse"))
+                    .Id = CType(IIf(IsDBNull(objDataReader("idSubject")), 0, objDataReader("idSubject")), UInteger)
+                    .SubjectName = IIf(IsDBNull(objDataReader("SubjectName")), "", objDataReader("SubjectName"))
+                    .ProportionBasicQuestions = IIf(IsDBNull(objDataReader("ProportionBasicQuestions")), 0, objDataReader("ProportionBasicQuestions"))
+                    .WeightBasicQuestion = IIf(IsDBNull(objDataReader("WeightBasicQuestion")), 0, objDataReader("WeightBasicQuestion"))
+                    .WaitTimeBasicQuestion = IIf(IsDBNull(objDataReader("WaitTimeBasicQuestion")), 1, objDataReader("WaitTimeBasicQuestion"))
+                    .ProportionIntermediateQuestions = IIf(IsDBNull(objDataReader("ProportionIntermediateQuestions")), 0, objDataReader("ProportionIntermediateQuestions"))
+                    .WeightIntermediateQuestion = IIf(IsDBNull(objDataReader("WeightIntermediateQuestion")), 0, objDataReader("WeightIntermediateQuestion"))
+                    .WaitTimeIntermediateQuestion = IIf(IsDBNull(objDataReader("WaitTimeIntermediateQuestion")), 1, objDataReader("WaitTimeIntermediateQuestion"))
+                    .ProportionAdvancedQuestions = IIf(IsDBNull(objDataReader("ProportionAdvancedQuestions")), 0, objDataReader("ProportionAdvancedQuestions"))
+                    .WeightAdvancedQuestion = IIf(IsDBNull(objDataReader("WeightAdvancedQuestion")), 0, objDataReader("WeightAdvancedQuestion"))
+                    .WaitTimeAdvancedQuestion = IIf(IsDBNull(objDataReader("WaitTimeAdvancedQuestion")), 1, objDataReader("WaitTimeAdvancedQuestion"))
+                    .ProportionComplexQuestions = IIf(IsDBNull(objDataReader("ProportionComplexQuestions")), 0, objDataReader("ProportionComplexQuestions"))
+                    .WeightComplexQuestion = IIf(IsDBNull(objDataReader("WeightComplexQuestion")), 0, objDataReader("WeightComplexQuestion"))
+                    .WaitTimeComplexQuestion = IIf(IsDBNull(objDataReader("WaitTimeComplexQuestion")), 1, objDataReader("WaitTimeComplexQuestion"))
+                    .OutOfUse = IIf(IsDBNull(objDataReader("OutOfUse")), False, objDataReader("OutOfUse"))
 
 
                     Me.Add(objsubject)
@@ -324,26 +324,26 @@ Public Class clsSubjectsCol
 
             End While
 
-            prmDataReader.Close()
-            prmDataReader = Nothing
+            objDataReader.Close()
+            objDataReader = Nothing
 
-            prmCommand.Dispose()
-            prmCommand = Nothing
+            objCommand.Dispose()
+            objCommand = Nothing
 
             ' Closing the connection here also ends its use by the reader and command that were
             ' released above.
-            If prmConnection.State = ConnectionState.Open Then prmConnection.Close()
+            If objConnection.State = ConnectionState.Open Then objConnection.Close()
 
-            prmConnection = Nothing
+            objConnection = Nothing
 
         Catch ex As Exception
-            prmDataReader = Nothing
+            objDataReader = Nothing
 
-            prmCommand = Nothing
+            objCommand = Nothing
 
-            If prmConnection IsNot Nothing AndAlso prmConnection.State = ConnectionState.Open Then prmConnection.Close()
+            If objConnection IsNot Nothing AndAlso objConnection.State = ConnectionState.Open Then objConnection.Close()
 
-            prmConnection = Nothing
+            objConnection = Nothing
 
             ' The message prefix uses the runtime type name, so a subclass reports its own name.
             Throw New Exception(Me.[GetType]().ToString() & ".LoadByidQuestionList: " & ex.Message, ex)
@@ -398,56 +398,56 @@ Public Class clsSubjectsCol
     ''' </summary>
     Public Sub LoadBy(ByVal prmSubjectName As String)
 
-        Dim prmConnection As OleDb.OleDbConnection = Nothing
-        Dim prmCommand As OleDb.OleDbCommand = Nothing
-        Dim prmDataReader As OleDb.OleDbDataReader = Nothing
+        Dim objConnection As OleDb.OleDbConnection = Nothing
+        Dim objCommand As OleDb.OleDbCommand = Nothing
+        Dim objDataReader As OleDb.OleDbDataReader = Nothing
 
         Dim objSubjectTemp As clsSubject
         ' " 1 = 1 " is always true, so every further condition can be appended with a leading AND.
-        Dim prmWhere As String = " 1 = 1 "
-        Dim prmHQL As String = ""
+        Dim strWhere As String = " 1 = 1 "
+        Dim strSQL As String = ""
         Try
 
-            prmWhere += " AND SubjectName = ?"
+            strWhere += " AND SubjectName = ?"
 
-            prmHQL = wpSelectBy
+            strSQL = wpSelectBy
 
-            prmHQL = String.Format(prmHQL, prmWhere)
+            strSQL = String.Format(strSQL, strWhere)
 
-            prmConnection = New OleDb.OleDbConnection(ConnectionString)
-            prmCommand = New OleDb.OleDbCommand(prmHQL, prmConnection)
+            objConnection = New OleDb.OleDbConnection(ConnectionString)
+            objCommand = New OleDb.OleDbCommand(strSQL, objConnection)
             ' OLE DB parameters are positional. The name "?" is ignored, and parameters must be
             ' added in the same order as the ? marks in the query text.
-            prmCommand.Parameters.AddWithValue("?", prmSubjectName)
+            objCommand.Parameters.AddWithValue("?", prmSubjectName)
 
-            prmConnection.Open()
+            objConnection.Open()
 
             ' Setting the command type after Open is fine, because it only has to be set before
             ' ExecuteReader.
-            prmCommand.CommandType = CommandType.Text
+            objCommand.CommandType = CommandType.Text
 
-            prmDataReader = prmCommand.ExecuteReader
+            objDataReader = objCommand.ExecuteReader
 
-            While prmDataReader.Read()
+            While objDataReader.Read()
 
                 objSubjectTemp = New clsSubject
                 With objSubjectTemp
 
-                    .Id = CType(IIf(IsDBNull(prmDataReader("idSubject")), 0, prmDataReader("idSubject")), UInteger)
-                    .SubjectName = IIf(IsDBNull(prmDataReader("SubjectName")), "", prmDataReader("SubjectName"))
-                    .ProportionBasicQuestions = IIf(IsDBNull(prmDataReader("ProportionBasicQuestions")), 0, prmDataReader("ProportionBasicQuestions"))
-                    .WeightBasicQuestion = IIf(IsDBNull(prmDataReader("WeightBasicQuestion")), 0, prmDataReader("WeightBasicQuestion"))
-                    .WaitTimeBasicQuestion = IIf(IsDBNull(prmDataReader("WaitTimeBasicQuestion")), 1, prmDataReader("WaitTimeBasicQuestion"))
-                    .ProportionIntermediateQuestions = IIf(IsDBNull(prmDataReader("ProportionIntermediateQuestions")), 0, prmDataReader("ProportionIntermediateQuestions"))
-                    .WeightIntermediateQuestion = IIf(IsDBNull(prmDataReader("WeightIntermediateQuestion")), 0, prmDataReader("WeightIntermediateQuestion"))
-                    .WaitTimeIntermediateQuestion = IIf(IsDBNull(prmDataReader("WaitTimeIntermediateQuestion")), 1, prmDataReader("WaitTimeIntermediateQuestion"))
-                    .ProportionAdvancedQuestions = IIf(IsDBNull(prmDataReader("ProportionAdvancedQuestions")), 0, prmDataReader("ProportionAdvancedQuestions"))
-                    .WeightAdvancedQuestion = IIf(IsDBNull(prmDataReader("WeightAdvancedQuestion")), 0, prmDataReader("WeightAdvancedQuestion"))
-                    .WaitTimeAdvancedQuestion = IIf(IsDBNull(prmDataReader("WaitTimeAdvancedQuestion")), 1, prmDataReader("WaitTimeAdvancedQuestion"))
-                    .ProportionComplexQuestions = IIf(IsDBNull(prmDataReader("ProportionComplexQuestions")), 0, prmDataReader("ProportionComplexQuestions"))
-                    .WeightComplexQuestion = IIf(IsDBNull(prmDataReader("WeightComplexQuestion")), 0, prmDataReader("WeightComplexQuestion"))
-                    .WaitTimeComplexQuestion = IIf(IsDBNull(prmDataReader("WaitTimeComplexQuestion")), 1, prmDataReader("WaitTimeComplexQuestion"))
-                    .OutOfUse = IIf(IsDBNull(prmDataReader("OutOfUse")), False, prmDataReader("OutOfUse"))
+                    .Id = CType(IIf(IsDBNull(objDataReader("idSubject")), 0, objDataReader("idSubject")), UInteger)
+                    .SubjectName = IIf(IsDBNull(objDataReader("SubjectName")), "", objDataReader("SubjectName"))
+                    .ProportionBasicQuestions = IIf(IsDBNull(objDataReader("ProportionBasicQuestions")), 0, objDataReader("ProportionBasicQuestions"))
+                    .WeightBasicQuestion = IIf(IsDBNull(objDataReader("WeightBasicQuestion")), 0, objDataReader("WeightBasicQuestion"))
+                    .WaitTimeBasicQuestion = IIf(IsDBNull(objDataReader("WaitTimeBasicQuestion")), 1, objDataReader("WaitTimeBasicQuestion"))
+                    .ProportionIntermediateQuestions = IIf(IsDBNull(objDataReader("ProportionIntermediateQuestions")), 0, objDataReader("ProportionIntermediateQuestions"))
+                    .WeightIntermediateQuestion = IIf(IsDBNull(objDataReader("WeightIntermediateQuestion")), 0, objDataReader("WeightIntermediateQuestion"))
+                    .WaitTimeIntermediateQuestion = IIf(IsDBNull(objDataReader("WaitTimeIntermediateQuestion")), 1, objDataReader("WaitTimeIntermediateQuestion"))
+                    .ProportionAdvancedQuestions = IIf(IsDBNull(objDataReader("ProportionAdvancedQuestions")), 0, objDataReader("ProportionAdvancedQuestions"))
+                    .WeightAdvancedQuestion = IIf(IsDBNull(objDataReader("WeightAdvancedQuestion")), 0, objDataReader("WeightAdvancedQuestion"))
+                    .WaitTimeAdvancedQuestion = IIf(IsDBNull(objDataReader("WaitTimeAdvancedQuestion")), 1, objDataReader("WaitTimeAdvancedQuestion"))
+                    .ProportionComplexQuestions = IIf(IsDBNull(objDataReader("ProportionComplexQuestions")), 0, objDataReader("ProportionComplexQuestions"))
+                    .WeightComplexQuestion = IIf(IsDBNull(objDataReader("WeightComplexQuestion")), 0, objDataReader("WeightComplexQuestion"))
+                    .WaitTimeComplexQuestion = IIf(IsDBNull(objDataReader("WaitTimeComplexQuestion")), 1, objDataReader("WaitTimeComplexQuestion"))
+                    .OutOfUse = IIf(IsDBNull(objDataReader("OutOfUse")), False, objDataReader("OutOfUse"))
 
 
                     Me.Add(objSubjectTemp)
@@ -456,26 +456,26 @@ Public Class clsSubjectsCol
                 objSubjectTemp = Nothing
             End While
 
-            prmDataReader.Close()
-            prmDataReader = Nothing
+            objDataReader.Close()
+            objDataReader = Nothing
 
-            prmCommand.Dispose()
-            prmCommand = Nothing
+            objCommand.Dispose()
+            objCommand = Nothing
 
             ' The state check avoids calling Close on a connection that never opened, and Dispose
             ' follows so the pooled connection is released.
-            If prmConnection.State = ConnectionState.Open Then prmConnection.Close()
-            prmConnection.Dispose()
-            prmConnection = Nothing
+            If objConnection.State = ConnectionState.Open Then objConnection.Close()
+            objConnection.Dispose()
+            objConnection = Nothing
 
         Catch ex As Exception
 
-            If prmCommand IsNot Nothing Then prmCommand.Dispose()
-            prmCommand = Nothing
+            If objCommand IsNot Nothing Then objCommand.Dispose()
+            objCommand = Nothing
 
-            If prmConnection IsNot Nothing AndAlso prmConnection.State = ConnectionState.Open Then prmConnection.Close()
-            If prmConnection IsNot Nothing Then prmConnection.Dispose()
-            prmConnection = Nothing
+            If objConnection IsNot Nothing AndAlso objConnection.State = ConnectionState.Open Then objConnection.Close()
+            If objConnection IsNot Nothing Then objConnection.Dispose()
+            objConnection = Nothing
 
             Throw New Exception(Me.[GetType]().ToString() & ".LoadBy: " & ex.Message, ex)
 

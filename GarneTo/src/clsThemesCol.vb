@@ -1,7 +1,6 @@
 Option Explicit On
 
 Imports System.Data
-Imports System.Data.Odbc
 Imports System.Data.OleDb
 
 Public Class clsThemesCol

@@ -1,13 +1,13 @@
 Imports System.IO
 Imports Xunit
 
-''' <summary>J1-J8: opening the database, and the catalogue of subjects, themes, sub-themes,
+''' <summary>Opening the database, and the catalogue of subjects, themes, sub-themes,
 ''' references, answers and readings.</summary>
 Public Class CatalogTests
     Inherits GarneToTest
 
     <Fact>
-    Public Sub J1_InicializeFindsTheDatabaseInTheFolder()
+    Public Sub InicializeFindsTheDatabaseInTheFolder()
         Assert.Equal("Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & Path.Combine(Folder, "exams.accdb") & ";Jet OLEDB:Database Password= YOUR_DATABASE_PASSWORD;",
                      clsGeneral.ConnectionString)
 
@@ -20,7 +20,7 @@ Public Class CatalogTests
     End Sub
 
     <Fact>
-    Public Sub J2_SubjectIsSavedLoadedAndListed()
+    Public Sub SubjectIsSavedLoadedAndListed()
         Dim saved As New clsSubject
         saved.SubjectName = "Physics"
         saved.ProportionBasicQuestions = 0.25
@@ -39,7 +39,7 @@ Public Class CatalogTests
     End Sub
 
     <Fact>
-    Public Sub J2_RetiringASubjectRetiresItsThemesAndSubthemes()
+    Public Sub RetiringASubjectRetiresItsThemesAndSubthemes()
         Dim idSubject = NewSubject("History")
         Dim idTheme = NewTheme(idSubject, "Rome")
         Dim idSubtheme = NewSubtheme(idTheme, "Empire")
@@ -66,7 +66,7 @@ Public Class CatalogTests
     End Sub
 
     <Fact>
-    Public Sub J3_ThemeIsSavedUpdatedAndListedBySubject()
+    Public Sub ThemeIsSavedUpdatedAndListedBySubject()
         Dim idSubject = NewSubject("Biology")
         Dim id = NewTheme(idSubject, "Cells")
         NewTheme(NewSubject("Chemistry"), "Atoms")
@@ -87,7 +87,7 @@ Public Class CatalogTests
     End Sub
 
     <Fact>
-    Public Sub J3_RetiringAThemeRetiresItsSubthemesAndUpdateBringsItBack()
+    Public Sub RetiringAThemeRetiresItsSubthemesAndUpdateBringsItBack()
         Dim idTheme = NewTheme(NewSubject("Geography"), "Rivers")
         Dim idSubtheme = NewSubtheme(idTheme, "Deltas")
         Dim theme As New clsTheme
@@ -107,7 +107,7 @@ Public Class CatalogTests
     End Sub
 
     <Fact>
-    Public Sub J4_SubthemeIsSavedAndFoundByNameWithinItsTheme()
+    Public Sub SubthemeIsSavedAndFoundByNameWithinItsTheme()
         Dim idTheme = NewTheme(NewSubject("Music"), "Harmony")
         Dim otherTheme = NewTheme(NewSubject("Dance"), "Rhythm")
         NewSubtheme(otherTheme, "Chords")
@@ -122,7 +122,7 @@ Public Class CatalogTests
     End Sub
 
     <Fact>
-    Public Sub J5_ReferenceTypeIsSavedRenamedAndListed()
+    Public Sub ReferenceTypeIsSavedRenamedAndListed()
         Dim saved As New clsReferenceType
         saved.ReferenceTypeName = "Book"
         Dim id = saved.Save()
@@ -138,7 +138,7 @@ Public Class CatalogTests
     End Sub
 
     <Fact>
-    Public Sub J5_RetiringAReferenceTypeRetiresItsReferences()
+    Public Sub RetiringAReferenceTypeRetiresItsReferences()
         Dim type As New clsReferenceType
         type.ReferenceTypeName = "Journal"
         type.Id = type.Save()
@@ -156,7 +156,7 @@ Public Class CatalogTests
     End Sub
 
     <Fact>
-    Public Sub J6_ReferenceIsSavedAndFoundByTitleAndType()
+    Public Sub ReferenceIsSavedAndFoundByTitleAndType()
         Dim type As New clsReferenceType
         type.ReferenceTypeName = "Book"
         type.Id = type.Save()
@@ -177,7 +177,7 @@ Public Class CatalogTests
     End Sub
 
     <Fact>
-    Public Sub J6_LoadByJoinsItsFlagsAndBindsTextWithQuotesAndQuestionMarks()
+    Public Sub LoadByJoinsItsFlagsAndBindsTextWithQuotesAndQuestionMarks()
         Dim type As New clsReferenceType
         type.ReferenceTypeName = "Article"
         type.Id = type.Save()
@@ -218,7 +218,7 @@ Public Class CatalogTests
     End Sub
 
     <Fact>
-    Public Sub J7_AnswersAreSavedAndListedForTheirQuestion()
+    Public Sub AnswersAreSavedAndListedForTheirQuestion()
         Dim idQuestion = NewQuestion(0, 0, 1)
         For Each answerText In {"x + 1", "x - 1"}
             Dim answer As New clsAnswer
@@ -235,7 +235,7 @@ Public Class CatalogTests
     End Sub
 
     <Fact>
-    Public Sub J7_RetiredAnswersLeaveTheQuestionsList()
+    Public Sub RetiredAnswersLeaveTheQuestionsList()
         Dim idQuestion = NewQuestion(0, 0, 1)
         Dim answer As New clsAnswer
         answer.Question.Id = idQuestion
@@ -251,7 +251,7 @@ Public Class CatalogTests
     End Sub
 
     <Fact>
-    Public Sub J8_ReadingIsSavedLinkedAndCounted()
+    Public Sub ReadingIsSavedLinkedAndCounted()
         Dim reading As New clsReading
         reading.Reading = "Once upon a time"
         Dim id = reading.SaveReturnMax()
@@ -282,7 +282,7 @@ Public Class CatalogTests
     End Sub
 
     <Fact>
-    Public Sub J8_LinksAreDeletedByReadingOrByQuestion()
+    Public Sub LinksAreDeletedByReadingOrByQuestion()
         Dim reading As New clsReading
         reading.Reading = "Passage"
         reading.Id = reading.SaveReturnMax()

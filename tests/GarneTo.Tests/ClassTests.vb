@@ -1,6 +1,6 @@
 Imports Xunit
 
-''' <summary>J22-J23: classes, and a class's grading scheme and grade sheet.</summary>
+''' <summary>Classes, and a class's grading scheme and grade sheet.</summary>
 Public Class ClassTests
     Inherits GarneToTest
 
@@ -11,7 +11,7 @@ Public Class ClassTests
     End Function
 
     <Fact>
-    Public Sub J22_ActiveClassesAreListed()
+    Public Sub ActiveClassesAreListed()
         Dim id = NewClass("Algebra A", New Date(2026, 2, 1))
         NewClass("Algebra B", New Date(2026, 2, 1), outOfUse:=True)
 
@@ -26,7 +26,7 @@ Public Class ClassTests
     End Sub
 
     <Fact>
-    Public Sub J22_LoadByAndsNameAndStartDateRange()
+    Public Sub LoadByAndsNameAndStartDateRange()
         NewClass("Algebra A", New Date(2026, 2, 1))
         NewClass("Algebra B", New Date(2026, 8, 1))
         NewClass("History", New Date(2026, 2, 1))
@@ -41,7 +41,7 @@ Public Class ClassTests
     End Sub
 
     <Fact>
-    Public Sub J22_RollBackRemovesTheClassAndItsGradingRows()
+    Public Sub RollBackRemovesTheClassAndItsGradingRows()
         Dim id = NewClass("Algebra A", New Date(2026, 2, 1))
         Dim kept = NewClass("Algebra B", New Date(2026, 2, 1))
         For Each idClass In {id, kept}
@@ -84,7 +84,7 @@ Public Class ClassTests
     End Function
 
     <Fact>
-    Public Sub J23_CategoryWeightLoadsItsClassAndCategory()
+    Public Sub CategoryWeightLoadsItsClassAndCategory()
         Dim saved = GradingScheme()
         Assert.Equal(1UI, saved.Id)
 
@@ -107,7 +107,7 @@ Public Class ClassTests
     End Sub
 
     <Fact>
-    Public Sub J23_StudentRowLoadsItsCategoryWeightAndClass()
+    Public Sub StudentRowLoadsItsCategoryWeightAndClass()
         GradingScheme()
         Assert.IsType(Of DBNull)(Scalar("SELECT [TAG] AS value FROM tblClass_Student"))
 
@@ -135,7 +135,7 @@ Public Class ClassTests
     End Sub
 
     <Fact>
-    Public Sub J23_GradeSheetColumnsFollowTheirOrder()
+    Public Sub GradeSheetColumnsFollowTheirOrder()
         GradingScheme()
         Exec("UPDATE tblClass_Student SET [TAG] = 'EX'")
         For Each number In {2UI, 1UI}

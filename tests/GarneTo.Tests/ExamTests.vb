@@ -1,6 +1,6 @@
 Imports Xunit
 
-''' <summary>J13-J17: exam format types, exams, an exam's question rows, results per student and
+''' <summary>Exam format types, exams, an exam's question rows, results per student and
 ''' the exam history.</summary>
 Public Class ExamTests
     Inherits GarneToTest
@@ -13,14 +13,14 @@ Public Class ExamTests
     End Function
 
     <Fact>
-    Public Sub J13_ExamFormatTypesAreListedByName()
+    Public Sub ExamFormatTypesAreListedByName()
         Dim types As New clsExamFormatTypeCol
         types.Load()
         Assert.Equal({"Evaluacion", "Educativo", "Guia_Estudio", "Simulacion"}, types.Cast(Of clsExamFormatType).Select(Function(t) t.Description))
     End Sub
 
     <Fact>
-    Public Sub J14_ExamsAreListedWithTheirFields()
+    Public Sub ExamsAreListedWithTheirFields()
         Dim id = NewExam("Final", score:=8.5, idStudent:=3)
 
         Dim exams As New clsExamsCol
@@ -37,7 +37,7 @@ Public Class ExamTests
     End Sub
 
     <Fact>
-    Public Sub J14_LoadByAndsItsFilters()
+    Public Sub LoadByAndsItsFilters()
         NewExam("Algebra final", score:=9.0, applyDate:=New Date(2026, 5, 10))
         NewExam("Algebra quiz", score:=6.0, applyDate:=New Date(2026, 5, 10))
         NewExam("Algebra midterm", score:=7.0, applyDate:=New Date(2026, 4, 1))
@@ -60,7 +60,7 @@ Public Class ExamTests
     End Sub
 
     <Fact>
-    Public Sub J15_ExamQuestionRowsLoadTheirExamAndQuestion()
+    Public Sub ExamQuestionRowsLoadTheirExamAndQuestion()
         Dim idExam = NewExam("Final")
         Dim idQuestion = NewQuestion(1, 1, 2, text:="2 + 2?")
         Exec("INSERT INTO tblAnswer ([idQuestion], [AnswerText]) VALUES (?, '4')", idQuestion)
@@ -77,7 +77,7 @@ Public Class ExamTests
     End Sub
 
     <Fact>
-    Public Sub J15_AnswerAndScoreAreWrittenAndReadBackPairByPair()
+    Public Sub AnswerAndScoreAreWrittenAndReadBackPairByPair()
         Dim idExam = NewExam("Final")
         Dim first = NewQuestion(1, 1, 1)
         Dim second = NewQuestion(1, 1, 1)
@@ -110,7 +110,7 @@ Public Class ExamTests
     End Sub
 
     <Fact>
-    Public Sub J15_AFailedLoadResetsTheObjectAndWrapsTheError()
+    Public Sub AFailedLoadResetsTheObjectAndWrapsTheError()
         Dim question As New clsQuestion
         question.Id = NewQuestion(1, 1, 1, text:="kept?")
         question.Load()
@@ -126,7 +126,7 @@ Public Class ExamTests
     End Sub
 
     <Fact>
-    Public Sub J16_ResultsPerStudentJoinNameAndWeightedAverage()
+    Public Sub ResultsPerStudentJoinNameAndWeightedAverage()
         Dim student As New clsStudent
         student.Name = "Ana"
         student.FatherSurname = "Lopez"
@@ -149,7 +149,7 @@ Public Class ExamTests
     End Sub
 
     <Fact>
-    Public Sub J17_HistoryExamsAreFilteredByScoreRange()
+    Public Sub HistoryExamsAreFilteredByScoreRange()
         For Each score In {4.0, 7.5, 9.0}
             Exec("INSERT INTO tblHistoryExam ([idExam], [ExamTitle], [Subject], [StudentControlNumber], [Dummy03]) VALUES (?, 'Final', 'Math', '2041', ?)", CInt(score), score)
         Next
@@ -169,7 +169,7 @@ Public Class ExamTests
     End Sub
 
     <Fact>
-    Public Sub J17_HistoryRowsAreSavedUpdatedAndFound()
+    Public Sub HistoryRowsAreSavedUpdatedAndFound()
         Dim question As New clsHistoryExam_Question
         question.idExam = 7
         question.idQuestion = 3

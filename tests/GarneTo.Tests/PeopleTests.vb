@@ -1,6 +1,6 @@
 Imports Xunit
 
-''' <summary>J18-J21: students, schools, the instructor profile and the calendar owners.</summary>
+''' <summary>Students, schools, the instructor profile and the calendar owners.</summary>
 Public Class PeopleTests
     Inherits GarneToTest
 
@@ -16,7 +16,7 @@ Public Class PeopleTests
     End Sub
 
     <Fact>
-    Public Sub J18_StudentsAreSavedAndFoundByNamePart()
+    Public Sub StudentsAreSavedAndFoundByNamePart()
         NewStudent("Ana", "O'Neil", "", 2041)
         NewStudent("Juan", "Perez", "Diaz", 2042)
 
@@ -30,7 +30,7 @@ Public Class PeopleTests
     End Sub
 
     <Fact>
-    Public Sub J18_RetiredStudentsLeaveTheListButStayReadable()
+    Public Sub RetiredStudentsLeaveTheListButStayReadable()
         NewStudent("Ana", "Lopez", "Diaz", 1)
         NewStudent("Luis", "Ruiz", "Gil", 2)
         Dim student As New clsStudent
@@ -48,7 +48,7 @@ Public Class PeopleTests
     End Sub
 
     <Fact>
-    Public Sub J19_SchoolIsSavedWithItsInstructorLink()
+    Public Sub SchoolIsSavedWithItsInstructorLink()
         Dim school As New clsSchool
         school.SchoolName = "North High"
         school.City = "Monterrey"
@@ -65,7 +65,7 @@ Public Class PeopleTests
     End Sub
 
     <Fact>
-    Public Sub J19_SchoolsWithClassesFollowTheClassesState()
+    Public Sub SchoolsWithClassesFollowTheClassesState()
         For Each name In {"North", "South"}
             Dim school As New clsSchool
             school.SchoolName = name
@@ -82,7 +82,7 @@ Public Class PeopleTests
     End Sub
 
     <Fact>
-    Public Sub J20_InstructorProfileIsSavedOnceAndOwnsTheCalendar()
+    Public Sub InstructorProfileIsSavedOnceAndOwnsTheCalendar()
         Dim instructor As New clsInstructor
         instructor.Name = "Maria"
         instructor.FatherSurname = "Gomez"
@@ -110,7 +110,7 @@ Public Class PeopleTests
     End Sub
 
     <Fact>
-    Public Sub J20_DeletingTheInstructorRemovesOwnerAndRetiresClasses()
+    Public Sub DeletingTheInstructorRemovesOwnerAndRetiresClasses()
         Dim instructor As New clsInstructor
         instructor.Name = "Maria"
         instructor.Save()
@@ -130,7 +130,7 @@ Public Class PeopleTests
     End Sub
 
     <Fact>
-    Public Sub J21_OwnersAreListedAndFilteredByName()
+    Public Sub OwnersAreListedAndFilteredByName()
         For Each name In {"Maria Gomez", "Pedro Ruiz"}
             Dim owner As New clsOwners
             owner.OwnerKey.Id = If(name.StartsWith("M"), 1UI, 2UI)

@@ -1,7 +1,7 @@
 Imports System.Collections.Specialized
 Imports Xunit
 
-''' <summary>J9-J12: searching the question bank, counting it, planning an exam's difficulty mix
+''' <summary>Searching the question bank, counting it, planning an exam's difficulty mix
 ''' and ordering the questions for presentation.</summary>
 Public Class QuestionBankTests
     Inherits GarneToTest
@@ -24,7 +24,7 @@ Public Class QuestionBankTests
     End Function
 
     <Fact>
-    Public Sub J9_LoadFilterNarrowsFromSubjectToThemeToSubtheme()
+    Public Sub LoadFilterNarrowsFromSubjectToThemeToSubtheme()
         Dim inEquations = NewQuestion(idTheme, idEquations, 1)
         Dim inGraphs = NewQuestion(idTheme, idGraphs, 1)
         Dim inGeometry = NewQuestion(NewTheme(idSubject, "Geometry"), 0, 1)
@@ -44,7 +44,7 @@ Public Class QuestionBankTests
     End Sub
 
     <Fact>
-    Public Sub J9_LoadFilterLeavesOutRetiredReadingAndNonInteractiveQuestions()
+    Public Sub LoadFilterLeavesOutRetiredReadingAndNonInteractiveQuestions()
         Dim kept = NewQuestion(idTheme, idEquations, 1, formatType:=12)
         Dim essay = NewQuestion(idTheme, idEquations, 1, formatType:=6)
         Dim retired = NewQuestion(idTheme, idEquations, 1)
@@ -61,7 +61,7 @@ Public Class QuestionBankTests
     End Sub
 
     <Fact>
-    Public Sub J9_WrittenExamKeepsAnImageQuestionOnlyWithAnImageFile()
+    Public Sub WrittenExamKeepsAnImageQuestionOnlyWithAnImageFile()
         Dim plain = NewQuestion(idTheme, idEquations, 1)
         Dim withImage = NewQuestion(idTheme, idEquations, 1, includesImage:=True, media:="graphs/parabola.PNG")
         NewQuestion(idTheme, idEquations, 1, includesImage:=True, media:="graphs/parabola.txt")
@@ -73,7 +73,7 @@ Public Class QuestionBankTests
     End Sub
 
     <Fact>
-    Public Sub J9_QuestionsOfAnExamLoadRetiredOnesToo()
+    Public Sub QuestionsOfAnExamLoadRetiredOnesToo()
         Dim question = NewQuestion(idTheme, idEquations, 3, text:="Solve x")
         Exec("UPDATE tblQuestion SET [OutOfUse] = TRUE WHERE [idQuestion] = ?", question)
         Exec("INSERT INTO tblExam ([ExamTitle]) VALUES ('Final')")
@@ -87,7 +87,7 @@ Public Class QuestionBankTests
     End Sub
 
     <Fact>
-    Public Sub J10_StatusBarCountsAThemeAndASubtheme()
+    Public Sub StatusBarCountsAThemeAndASubtheme()
         For Each level In {1, 1, 2, 4}
             NewQuestion(idTheme, idEquations, level)
         Next
@@ -121,7 +121,7 @@ Public Class QuestionBankTests
     End Function
 
     <Fact>
-    Public Sub J11_CustomizedPlanTakesTheSharesStoredForTheLanguage()
+    Public Sub CustomizedPlanTakesTheSharesStoredForTheLanguage()
         For Each level In {1, 1, 1, 1, 1, 2, 2, 2, 3, 3, 4, 4}
             NewQuestion(idTheme, idEquations, level)
         Next
@@ -140,7 +140,7 @@ Public Class QuestionBankTests
     End Sub
 
     <Fact>
-    Public Sub J11_BestOptionMovesTheShortfallToLevelsWithRoom()
+    Public Sub BestOptionMovesTheShortfallToLevelsWithRoom()
         For Each level In {1, 1, 2, 2, 2, 3, 3, 3, 4, 4}
             NewQuestion(idTheme, idEquations, level)
         Next
@@ -154,7 +154,7 @@ Public Class QuestionBankTests
     End Sub
 
     <Fact>
-    Public Sub J11_ResultsTellASmallBankFromALevelThatCannotSupply()
+    Public Sub ResultsTellASmallBankFromALevelThatCannotSupply()
         For Each level In {1, 1, 1, 2}
             NewQuestion(idTheme, idEquations, level)
         Next
@@ -200,7 +200,7 @@ Public Class QuestionBankTests
     End Function
 
     <Fact>
-    Public Sub J12_QuestionsAreGroupedInTheSectionOrder()
+    Public Sub QuestionsAreGroupedInTheSectionOrder()
         Dim sections = {"5", "3", "1", "2", "4", "6", "7", "8", "9", "10", "11", "12"}
         Assert.Equal({5, 3, 3, 1}, Ordered({3, 1, 5, 3}, sections, False))
 
@@ -214,7 +214,7 @@ Public Class QuestionBankTests
     End Sub
 
     <Fact>
-    Public Sub J12_RandomOrderKeepsSectionsWholeAndAShortSectionListChangesNothing()
+    Public Sub RandomOrderKeepsSectionsWholeAndAShortSectionListChangesNothing()
         Dim random = Ordered({3, 1, 5, 3, 1}, {}, True)
         Assert.Equal({1, 1, 3, 3, 5}, random.OrderBy(Function(t) t))
         Assert.Equal(3, random.Zip(random.Skip(1)).Count(Function(p) p.First <> p.Second) + 1)
