@@ -372,7 +372,7 @@ Public Class clsReadingCol
             ' Trim drops the trailing space and Remove drops the last character, which is the
             ' final comma. For ids 3 and 7, " Q.[idQuestion] In (3, 7, " becomes "Q.[idQuestion]
             ' In (3, 7".
-            CadenaIn = Microsoft.VisualBasic.Trim(CadenaIn).Remove(Microsoft.VisualBasic.Len(Microsoft.VisualBasic.Trim(CadenaIn)) - 1)
+            CadenaIn = Trim(CadenaIn).Remove(Len(Trim(CadenaIn)) - 1)
             CadenaIn = CadenaIn & ")"
             str = wpSelectByQuestionList
             ' wpSelectByQuestionList has a single {0}, which takes the whole In clause.

@@ -331,13 +331,13 @@ Public Class clsSlidersControl
     Private Sub LevelSelection(ByVal prmQuestions As clsQuestionsCol)
         For Each item As clsQuestion In prmQuestions
             Select Case item.ComplexityLevel
-                Case 1
+                Case clsEnums.wgEnum_QuestionComplexityLevel.Basico
                     wpNumBasicQuestions = wpNumBasicQuestions + 1
-                Case 2
+                Case clsEnums.wgEnum_QuestionComplexityLevel.Intermedio
                     wpNumIntermediateQuestions = wpNumIntermediateQuestions + 1
-                Case 3
+                Case clsEnums.wgEnum_QuestionComplexityLevel.Avanzado
                     wpNumAdvancedQuestions = wpNumAdvancedQuestions + 1
-                Case 4
+                Case clsEnums.wgEnum_QuestionComplexityLevel.Complejo
                     wpNumComplexQuestions = wpNumComplexQuestions + 1
             End Select
         Next

@@ -421,49 +421,49 @@ Public Class clsStatusBar
                     ' There is no Case Else, so any other level is skipped. The four level
                     ' counters can therefore add up to less than the total for the scope.
                     Select Case wlQuestion.ComplexityLevel
-                        Case 1
+                        Case clsEnums.wgEnum_QuestionComplexityLevel.Basico
                             wpBasicQuestions_Subject += 1
-                        Case 2
+                        Case clsEnums.wgEnum_QuestionComplexityLevel.Intermedio
                             wpIntermediateQuestions_Subject += 1
-                        Case 3
+                        Case clsEnums.wgEnum_QuestionComplexityLevel.Avanzado
                             wpAdvancedQuestions_Subject += 1
-                        Case 4
+                        Case clsEnums.wgEnum_QuestionComplexityLevel.Complejo
                             wpComplexQuestions_Subject += 1
                     End Select
 
                 Case "Theme"
                     Select Case wlQuestion.ComplexityLevel
-                        Case 1
+                        Case clsEnums.wgEnum_QuestionComplexityLevel.Basico
                             wpBasicQuestions_Theme += 1
-                        Case 2
+                        Case clsEnums.wgEnum_QuestionComplexityLevel.Intermedio
                             wpIntermediateQuestions_Theme += 1
-                        Case 3
+                        Case clsEnums.wgEnum_QuestionComplexityLevel.Avanzado
                             wpAdvancedQuestions_Theme += 1
-                        Case 4
+                        Case clsEnums.wgEnum_QuestionComplexityLevel.Complejo
                             wpComplexQuestions_Theme += 1
                     End Select
 
                 Case "Subtheme"
                     Select Case wlQuestion.ComplexityLevel
-                        Case 1
+                        Case clsEnums.wgEnum_QuestionComplexityLevel.Basico
                             wpBasicQuestions_Subtheme += 1
-                        Case 2
+                        Case clsEnums.wgEnum_QuestionComplexityLevel.Intermedio
                             wpIntermediateQuestions_Subtheme += 1
-                        Case 3
+                        Case clsEnums.wgEnum_QuestionComplexityLevel.Avanzado
                             wpAdvancedQuestions_Subtheme += 1
-                        Case 4
+                        Case clsEnums.wgEnum_QuestionComplexityLevel.Complejo
                             wpComplexQuestions_Subtheme += 1
                     End Select
 
                 Case "Reference"
                     Select Case wlQuestion.ComplexityLevel
-                        Case 1
+                        Case clsEnums.wgEnum_QuestionComplexityLevel.Basico
                             wpBasicQuestions_Reference += 1
-                        Case 2
+                        Case clsEnums.wgEnum_QuestionComplexityLevel.Intermedio
                             wpIntermediateQuestions_Reference += 1
-                        Case 3
+                        Case clsEnums.wgEnum_QuestionComplexityLevel.Avanzado
                             wpAdvancedQuestions_Reference += 1
-                        Case 4
+                        Case clsEnums.wgEnum_QuestionComplexityLevel.Complejo
                             wpComplexQuestions_Reference += 1
                     End Select
 
