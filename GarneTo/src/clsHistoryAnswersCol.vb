@@ -1,4 +1,4 @@
-Imports system.Data.OleDb
+Imports System.Data.OleDb
 
 ''' <summary>
 ''' Typed list of clsHistoryAnswer items. Load and LoadBy append to whatever the list already

@@ -878,7 +878,7 @@ Public Class clsQuestionsCol
         Dim dbCmd As OleDb.OleDbCommand = Nothing
         Dim dbReader As OleDb.OleDbDataReader = Nothing
         Dim wlObjItem As clsQuestion
-        Dim wlSelectQry As String = " 1 = 1 "
+        Dim wlWhere As String = " 1 = 1 "
         Dim wlSQL As String = ""
         Try
             ' The length test runs on the trimmed text, but the untrimmed text is what gets
@@ -888,15 +888,15 @@ Public Class clsQuestionsCol
                 ' Doubling single quotes keeps the text inside the SQL literal: it's becomes
                 ' 'it''s'.
                 prmQuestionText = prmQuestionText.Replace("'", "''")
-                wlSelectQry = wlSelectQry & " AND [QuestionDetailText] = '" & prmQuestionText & "'"
+                wlWhere = wlWhere & " AND [QuestionDetailText] = '" & prmQuestionText & "'"
             Else
                 prmQuestionText = prmQuestionText.Replace("'", "''")
-                wlSelectQry = wlSelectQry & " AND [QuestionText] = '" & prmQuestionText & "'"
+                wlWhere = wlWhere & " AND [QuestionText] = '" & prmQuestionText & "'"
 
             End If
 
             wlSQL = wpSelectBy
-            wlSQL = String.Format(wlSQL, wlSelectQry)
+            wlSQL = String.Format(wlSQL, wlWhere)
 
             dbCon = New OleDb.OleDbConnection(clsGeneral.ConnectionString)
             dbCmd = New OleDb.OleDbCommand(wlSQL, dbCon)
@@ -966,19 +966,19 @@ Public Class clsQuestionsCol
         Dim dbCmd As OleDb.OleDbCommand = Nothing
         Dim dbReader As OleDb.OleDbDataReader = Nothing
         Dim wlObjItem As clsQuestion
-        Dim wlSelectQry As String = " 1 = 1 "
+        Dim wlWhere As String = " 1 = 1 "
         Dim wlSQL As String = ""
         Try
             prmQuestionText = prmQuestionText.Replace("'", "''")
-            wlSelectQry = wlSelectQry & " AND [QuestionText] = '" & prmQuestionText & "'"
+            wlWhere = wlWhere & " AND [QuestionText] = '" & prmQuestionText & "'"
 
 
             ' The ids are UInt32, so concatenation adds only digits. A value of 0 matches rows
             ' that store 0, not rows where the column is null.
-            wlSelectQry = wlSelectQry & " AND idSubTheme = " & prmIdSubTheme & " AND idReference = " & prmIdReference
+            wlWhere = wlWhere & " AND idSubTheme = " & prmIdSubTheme & " AND idReference = " & prmIdReference
 
             wlSQL = wpSelectBy
-            wlSQL = String.Format(wlSQL, wlSelectQry)
+            wlSQL = String.Format(wlSQL, wlWhere)
 
             dbCon = New OleDb.OleDbConnection(clsGeneral.ConnectionString)
             dbCmd = New OleDb.OleDbCommand(wlSQL, dbCon)
@@ -1047,17 +1047,17 @@ Public Class clsQuestionsCol
         Dim dbCmd As OleDb.OleDbCommand = Nothing
         Dim dbReader As OleDb.OleDbDataReader = Nothing
         Dim wlObjItem As clsQuestion
-        Dim wlSelectQry As String = " 1 = 1 "
+        Dim wlWhere As String = " 1 = 1 "
         Dim wlSQL As String = ""
         Try
             prmQuestionDetailText = prmQuestionDetailText.Replace("'", "''")
-            wlSelectQry = wlSelectQry & " AND [QuestionDetailText] = '" & prmQuestionDetailText & "'"
+            wlWhere = wlWhere & " AND [QuestionDetailText] = '" & prmQuestionDetailText & "'"
 
 
-            wlSelectQry = wlSelectQry & " AND idSubTheme = " & prmIdSubTheme & " AND idReference = " & prmIdReference
+            wlWhere = wlWhere & " AND idSubTheme = " & prmIdSubTheme & " AND idReference = " & prmIdReference
 
             wlSQL = wpSelectBy
-            wlSQL = String.Format(wlSQL, wlSelectQry)
+            wlSQL = String.Format(wlSQL, wlWhere)
 
             dbCon = New OleDb.OleDbConnection(clsGeneral.ConnectionString)
             dbCmd = New OleDb.OleDbCommand(wlSQL, dbCon)
